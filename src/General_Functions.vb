@@ -129,6 +129,24 @@ Partial Module General_Functions
 
     End Function
 
+    'function to build the transformation for drawing to a device of width x height pixels
+    Public Function CreateTransFromDC(ByVal hDC As IntPtr, ByVal width As Integer, ByVal height As Integer) As IDisplayTransformation
+        ' The visible bounds and the device frame both span the bitmap, so one map unit is one pixel.
+        Dim pEnv As IEnvelope = New EnvelopeClass
+        pEnv.PutCoords(0, 0, width, height)
+        Dim deviceRect As tagRECT
+        deviceRect.right = width
+        deviceRect.bottom = height
+
+        Dim pDisplayTransformation As IDisplayTransformation = New DisplayTransformation
+        pDisplayTransformation.VisibleBounds = pEnv
+        pDisplayTransformation.DeviceFrame = deviceRect
+        ' 88 is LOGPIXELSX, the device's horizontal resolution in dots per inch.
+        pDisplayTransformation.Resolution = GetDeviceCaps(hDC.ToInt32, 88)
+
+        Return pDisplayTransformation
+    End Function
+
     Public Function GetSeriesTextProperties(ByRef TextElement As ITextElement) As IPropertySet
         ' This raises vbObjectError + 1 instead of returning Nothing, so callers that cannot rule
         ' out a missing entry should test HasSeriesTextProperties first.

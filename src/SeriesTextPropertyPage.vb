@@ -81,16 +81,16 @@ Partial Public Class SeriesTextPropertyPage
     Private m_pMapSeriesFrames As Microsoft.VisualBasic.Collection
     Private m_pThematicSeriesFrames As Microsoft.VisualBasic.Collection
     Private m_pIndexLayer As IFeatureLayer
-    Private m_pSeriesIndexManager As FENDEVEXSeriesIndex.FENDEVEXSeriesIndexManager
+    Private m_pSeriesIndexManager As MLCSeriesIndex.MLCSeriesIndexManager
     Private m_pSeriesIndexElements As Microsoft.VisualBasic.Collection
     Private m_pSeriesIndexElement As IGroupElement
     Private m_pSeriesMapFrame As IMapFrame
 
-    Private m_pMapSeriesManager As FENDEVEXMapSeries.FENDEVEXMapSeriesManager
-    Private m_pThematicSeriesManager As FENDEVEXThemes.FENDEVEXThematicSeriesManager
+    Private m_pMapSeriesManager As MLCMapSeries.MLCMapSeriesManager
+    Private m_pThematicSeriesManager As MLCThemes.MLCThematicSeriesManager
 
     'Expression Builder
-    Private m_pExpressionBuilder As FENDEVEXExpressions.FENDEVEXExpressionEvaluator
+    Private m_pExpressionBuilder As MLCExpressions.MLCExpressionEvaluator
 
     'Specified Text Source type
     Private m_sTextSourceType As String
@@ -200,8 +200,8 @@ Partial Public Class SeriesTextPropertyPage
         Dim bSuccess As Object
         Dim pSeriesTextManager As ZalteViaManager
         Dim vWrapText As Object
-        Dim pMapSeriesManager As FENDEVEXMapSeries.FENDEVEXMapSeriesManager
-        Dim pSeriesIndexManager As FENDEVEXSeriesIndex.FENDEVEXSeriesIndexManager
+        Dim pMapSeriesManager As MLCMapSeries.MLCMapSeriesManager
+        Dim pSeriesIndexManager As MLCSeriesIndex.MLCSeriesIndexManager
 
         If m_dirtyFlag Then
 
@@ -229,7 +229,7 @@ Partial Public Class SeriesTextPropertyPage
                 ElseIf pSeriesTextManager.TextSourceType = "MapSeriesFrame" Then
                     'Set series text name from the parent series map frame
                     pDataFrame = pSeriesTextManager.ParentMapSeriesFrame
-                    pMapSeriesManager = New FENDEVEXMapSeries.FENDEVEXMapSeriesManager
+                    pMapSeriesManager = New MLCMapSeries.MLCMapSeriesManager
                     pMapSeriesManager.SetMapFrame(pDataFrame)
 
                     lPageNumber = pMapSeriesManager.DefaultPage
@@ -251,7 +251,7 @@ Partial Public Class SeriesTextPropertyPage
                 ElseIf pSeriesTextManager.TextSourceType = "SeriesIndexElement" Then
                     'Set series text from the parent series index element
                     pIndexElement = pSeriesTextManager.ParentSeriesIndexElement
-                    pSeriesIndexManager = New FENDEVEXSeriesIndex.FENDEVEXSeriesIndexManager
+                    pSeriesIndexManager = New MLCSeriesIndex.MLCSeriesIndexManager
                     pSeriesIndexManager.SetIndexElement(pIndexElement)
 
                     lPageNumber = pSeriesIndexManager.DefaultPage
@@ -504,9 +504,9 @@ Partial Public Class SeriesTextPropertyPage
         Dim pElementProperties As IElementProperties
         Dim pObject As Object
         Dim pMapFrame As IMapFrame
-        Dim pMSMgr As FENDEVEXMapSeries.FENDEVEXMapSeriesManager
-        Dim pTHMgr As FENDEVEXThemes.FENDEVEXThematicSeriesManager
-        Dim pIndexMgr As FENDEVEXSeriesIndex.FENDEVEXSeriesIndexManager
+        Dim pMSMgr As MLCMapSeries.MLCMapSeriesManager
+        Dim pTHMgr As MLCThemes.MLCThematicSeriesManager
+        Dim pIndexMgr As MLCSeriesIndex.MLCSeriesIndexManager
         Dim pType As Type
         Dim sName As String
         Dim bDoExtraction As Object
@@ -523,21 +523,20 @@ Partial Public Class SeriesTextPropertyPage
 
 
         '*** Get the application and the document interfaces
-        pType = Type.GetTypeFromProgID("esriFramework.AppRef")
-        pObject = System.Activator.CreateInstance(pType)
+        pObject = CreateObject("esriFramework.AppRef")
         pApp = pObject
         pMxDocument = pApp.Document
 
         '*** Initialize collections of applicable elements
         '   Map Series Frames		
         m_pMapSeriesFrames = New Microsoft.VisualBasic.Collection
-        m_pMapSeriesManager = New FENDEVEXMapSeries.FENDEVEXMapSeriesManager
+        m_pMapSeriesManager = New MLCMapSeries.MLCMapSeriesManager
         '   Thematic Series Frames
         m_pThematicSeriesFrames = New Microsoft.VisualBasic.Collection
-        m_pThematicSeriesManager = New FENDEVEXThemes.FENDEVEXThematicSeriesManager
+        m_pThematicSeriesManager = New MLCThemes.MLCThematicSeriesManager
         '   Series Index Elements		
         m_pSeriesIndexElements = New Microsoft.VisualBasic.Collection
-        m_pSeriesIndexManager = New FENDEVEXSeriesIndex.FENDEVEXSeriesIndexManager
+        m_pSeriesIndexManager = New MLCSeriesIndex.MLCSeriesIndexManager
 
         '*** Get all the elements in the layout
         '   Top level elements
@@ -1004,14 +1003,13 @@ Partial Public Class SeriesTextPropertyPage
         cmpDesc = New Microsoft.VisualBasic.Collection
 
         '*** Initialize the Expression Builder
-        m_pExpressionBuilder = New FENDEVEXExpressions.FENDEVEXExpressionEvaluator
+        m_pExpressionBuilder = New MLCExpressions.MLCExpressionEvaluator
 
         '   Get the current template manager
         Dim TemplateMgr As MLCTOCLayouts.MLCTOCLayoutsManager = New MLCTOCLayouts.MLCTOCLayoutsManager
 
         '   Get the application
-        pType = Type.GetTypeFromProgID("esriFramework.AppRef")
-        pObject = System.Activator.CreateInstance(pType)
+        pObject = CreateObject("esriFramework.AppRef")
         pApp = pObject
 
         '*** Setup calculation table for text source

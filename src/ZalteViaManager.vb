@@ -22,7 +22,6 @@ Imports MLCBookLayouts
 ''' time.
 ''' </summary>
 <ComClass(ZalteViaManager.ClassId, ZalteViaManager.InterfaceId, ZalteViaManager.EventsId), _
- ClassInterface(ClassInterfaceType.None), _
  ProgId("ZalteVia.ZalteViaManager")> _
 Public Class ZalteViaManager
   '************************************************************************************************************************
@@ -131,8 +130,7 @@ Public Class ZalteViaManager
       Dim pMxDoc As IMxDocument
       ' AppRef resolves to the running application, so this code works only inside the host
       ' application's process.
-      Dim AppRefType As Type = Type.GetTypeFromProgID("esriFramework.AppRef")
-      objAppRef = Activator.CreateInstance(AppRefType)
+      objAppRef = CreateObject("esriFramework.AppRef")
       pApplication = objAppRef
       pMxDoc = CType(pApplication.Document, IMxDocument)
       '***************************************************************************************************
@@ -337,8 +335,7 @@ Public Class ZalteViaManager
       Dim objAppRef As Object
       Dim pApplication As IApplication
       Dim pMxDoc As IMxDocument
-      Dim AppRefType As Type = Type.GetTypeFromProgID("esriFramework.AppRef")
-      objAppRef = Activator.CreateInstance(AppRefType)
+      objAppRef = CreateObject("esriFramework.AppRef")
       pApplication = objAppRef
       pMxDoc = CType(pApplication.Document, IMxDocument)
       '***************************************************************************************************
@@ -557,8 +554,7 @@ Public Class ZalteViaManager
     Dim pApplication As IApplication
     Dim pMxDoc As IMxDocument
     Dim pActiveView As IActiveView
-    Dim AppRefType As Type = Type.GetTypeFromProgID("esriFramework.AppRef")
-    objAppRef = Activator.CreateInstance(AppRefType)
+    objAppRef = CreateObject("esriFramework.AppRef")
     pApplication = objAppRef
     pMxDoc = CType(pApplication.Document, IMxDocument)
     pActiveView = pMxDoc.ActiveView
@@ -699,8 +695,7 @@ Public Class ZalteViaManager
     Dim objAppRef As Object
     Dim pApplication As IApplication
 
-    Dim AppRefType As Type = Type.GetTypeFromProgID("esriFramework.AppRef")
-    objAppRef = Activator.CreateInstance(AppRefType)
+    objAppRef = CreateObject("esriFramework.AppRef")
     pApplication = objAppRef
     '*** GET TOC PROJECT LEVEL PROPERTIES!
     sTemplate = pApplication.Templates.Item(pApplication.Templates.Count - 1)
@@ -959,8 +954,7 @@ Public Class ZalteViaManager
     Dim objAppRef As Object
     Dim pApplication As IApplication
 
-    Dim AppRefType As Type = Type.GetTypeFromProgID("esriFramework.AppRef")
-    objAppRef = Activator.CreateInstance(AppRefType)
+    objAppRef = CreateObject("esriFramework.AppRef")
     pApplication = objAppRef
     '*** GET TOC PROJECT LEVEL PROPERTIES!
     sTemplate = pApplication.Templates.Item(pApplication.Templates.Count - 1)
@@ -1112,8 +1106,7 @@ Public Class ZalteViaManager
     Dim objAppRef As Object
     Dim pApplication As IApplication
 
-    Dim AppRefType As Type = Type.GetTypeFromProgID("esriFramework.AppRef")
-    objAppRef = Activator.CreateInstance(AppRefType)
+    objAppRef = CreateObject("esriFramework.AppRef")
     pApplication = objAppRef
     '*** GET TOC PROJECT LEVEL PROPERTIES!
     sTemplate = pApplication.Templates.Item(pApplication.Templates.Count - 1)
@@ -1301,8 +1294,7 @@ Public Class ZalteViaManager
     Dim objAppRef As Object
     Dim pApplication As IApplication
 
-    Dim AppRefType As Type = Type.GetTypeFromProgID("esriFramework.AppRef")
-    objAppRef = Activator.CreateInstance(AppRefType)
+    objAppRef = CreateObject("esriFramework.AppRef")
     pApplication = objAppRef
     '*** GET TOC PROJECT LEVEL PROPERTIES!
     sTemplate = pApplication.Templates.Item(pApplication.Templates.Count - 1)
@@ -1462,6 +1454,7 @@ Public Class ZalteViaManager
 
     Dim iReference As Object
 
+    '*** POSITION IN THE OUTPUT (sLine) WHERE THE CURRENT LINE STARTS, AFTER ITS LAST LINE BREAK
     Dim iMasterCurrentPointer As Object
 
     '*** WITHIN WORD BUFFER ... WORD BUFFER GROWS UNTIL IT EXCEEDS WRAP LENGTH BOUNDARY
@@ -1507,9 +1500,12 @@ Public Class ZalteViaManager
         Do While iCombinedLineBufferLength <= iReference
           sChar = Mid(sExpression, iCombinedLineBufferLength, 1)
 
-          '*** SEE IF WE FOUND A NEW LINE
-          If sChar = vbCrLf Then
+          '*** SEE IF WE FOUND A NEW LINE ($$NEWLINE IS CR + LF): THE LF BREAKS THE LINE
+          If sChar = vbCr Or sChar = vbLf Then
+            If sChar = vbLf Then sLine = sLine & vbCrLf
+            iMasterCurrentPointer = Len(sLine)
             bBeginNewLine = True
+            bInNonWhiteSpaceWord = False
             sChar = " "
           End If
 
@@ -1545,8 +1541,8 @@ Public Class ZalteViaManager
                 bBeginNewLine = True
                 bInNonWhiteSpaceWord = False
                 iWordBufferLength = 0
-                '*** UPDATE THE MASTER POINTER TO EXCLUDE SPACE AND INCLUDE NEWLINE
-                iMasterCurrentPointer = iCombinedLineBufferLength - 1
+                '*** UPDATE THE MASTER POINTER TO START AFTER THE NEWLINE (THE SPACE IS DROPPED)
+                iMasterCurrentPointer = Len(sLine)
               ElseIf bInNonWhiteSpaceWord Then
                 '*** CASE 3 ... NEW CHARACTER IS PART OF A WORD
                 '*** MOVE THE WORD TO A NEW LINE
@@ -1555,7 +1551,7 @@ Public Class ZalteViaManager
                 bInNonWhiteSpaceWord = False
 
                 '*** UPDATE MASTER POINTER TO BEGIN WRAP AT THE START OF THE WORD
-                iMasterCurrentPointer = iCombinedLineBufferLength - iWordBufferLength
+                iMasterCurrentPointer = Len(sLine) - iWordBufferLength
                 iWordBufferLength = 0
               Else
                 '*** CASE 4 ... NO WORD BREAK AVAILABLE ... BREAK WITH A DASH
@@ -1565,7 +1561,7 @@ Public Class ZalteViaManager
                 iWordBufferLength = 0
 
                 '*** UPDATE MASTER POINTER TO BEGIN WRAP AT THE PREVIOUS CHARACTER
-                iMasterCurrentPointer = iCombinedLineBufferLength - 1
+                iMasterCurrentPointer = Len(sLine) - 2
               End If
             Else
               '*** SIMPLY ADD THE CURRENT CHARACTER
