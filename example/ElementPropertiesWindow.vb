@@ -13,9 +13,9 @@ Public Class ElementPropertiesWindow
     Private m_pPages As New List(Of IComPropertyPage)
     Private tabPages As New TabControl With {.Dock = DockStyle.Fill}
     Private pnlButtons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 34, .FlowDirection = FlowDirection.RightToLeft}
-    Private WithEvents cmdApply As New Button With {.Text = "Apply", .Enabled = False}
-    Private WithEvents cmdCancel As New Button With {.Text = "Cancel"}
-    Private WithEvents cmdOK As New Button With {.Text = "OK"}
+    Private WithEvents cmdApply As New Button With {.Name = "cmdApply", .Text = "Apply", .Enabled = False}
+    Private WithEvents cmdCancel As New Button With {.Name = "cmdCancel", .Text = "Cancel"}
+    Private WithEvents cmdOK As New Button With {.Name = "cmdOK", .Text = "OK"}
 
     Public Sub New(ByVal pSelection As ISet)
         Text = "Properties"
