@@ -26,6 +26,11 @@ Module Sample
         Return CType(CType(pElement, IElementProperties).CustomProperty, IPropertySet).GetProperty("SelriNexProperties").GetProperty(sName)
     End Function
 
+    '*** THE NAMED PROPERTIES' VALUES, JOINED WITH "|"
+    Function Joined(ByVal pProperties As IPropertySet, ByVal ParamArray sNames() As String) As String
+        Return String.Join("|", sNames.Select(Function(sName) pProperties.GetProperty(sName)))
+    End Function
+
     '*** THE TEXT THAT THE MAP BOOK DRAWS FOR THE PAGE
     Function Draw(ByVal pElement As IElement, ByVal lPage As Integer) As String
         Dim pManager As New ZalteViaManager

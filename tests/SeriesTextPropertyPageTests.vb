@@ -100,7 +100,7 @@ Public Class SeriesTextPropertyPageTests
         Button(pWindow, "cmdApply").PerformClick()
         '*** NO INDEX CHOSEN YET: NOT DRAWABLE
         Dim pProperties As IPropertySet = SelriNex(pGridLabel, "SeriesTextProperties")
-        Assert.Equal("SeriesIndexElement|<None>|False|2", String.Join("|", {"TextSourceType", "SeriesIndexElementName", "CanDrawText", "Version"}.Select(Function(s) pProperties.GetProperty(s))))
+        Assert.Equal("SeriesIndexElement|<None>|False|2", Joined(pProperties, "TextSourceType", "SeriesIndexElementName", "CanDrawText", "Version"))
         Assert.False(Button(pWindow, "cmdApply").Enabled)
 
         pPage.cmbSeriesIndexElement.SelectedIndex = 1
@@ -109,7 +109,7 @@ Public Class SeriesTextPropertyPageTests
         pPage.txtWrapLength.Text = "12"
         Button(pWindow, "cmdApply").PerformClick()
         pProperties = SelriNex(pGridLabel, "SeriesTextProperties")
-        Assert.Equal("Street Index|True|False|True|12", String.Join("|", {"SeriesIndexElementName", "CanDrawText", "HideText", "WrapText", "WrapLength"}.Select(Function(s) pProperties.GetProperty(s))))
+        Assert.Equal("Street Index|True|False|True|12", Joined(pProperties, "SeriesIndexElementName", "CanDrawText", "HideText", "WrapText", "WrapLength"))
         pWindow.Close()
     End Sub
 

@@ -7,10 +7,6 @@ Imports ZalteViaExample
 
 Public Class ZalteViaManagerTests
 
-    Private Shared Function Joined(ByVal pProperties As IPropertySet, ByVal ParamArray sNames() As String) As String
-        Return String.Join("|", sNames.Select(Function(sName) pProperties.GetProperty(sName)))
-    End Function
-
     <Fact>
     Public Sub Properties_AreMadeWithDefaultsAddedAndRemoved()
         Dim pManager As New ZalteViaManager
