@@ -233,11 +233,6 @@ Partial Module General_Functions
         ' FindMap returns Nothing when no map has this name.
         pMap = FindMap(pMxDoc, sDataFrameName)
         pFrameElement = pGraphicsContainer.FindFrame(pMap)
-        ' Raises instead of returning Nothing when no frame holds the map found by name.
-        If pFrameElement Is Nothing Then
-            Err.Raise(vbObjectError + 1, "GeneralFunctions.FindDataFrame", _
-                    "DataFrame Not found.")
-        End If
         pMapFrame = pFrameElement
         FindDataFrame = pMapFrame
 
@@ -311,11 +306,6 @@ Partial Module General_Functions
 
         End While
 
-        ' Raises instead of returning Nothing when no element matches.
-        If Not bFound Then
-            Err.Raise(vbObjectError + 1, "GeneralFunctions.FindElementByName", _
-                    "Dlement Not found.")
-        End If
         FindElementByName = qElement
     End Function
 

@@ -86,6 +86,24 @@ Public Class SeriesTextPropertyPageTests
     End Sub
 
     <Fact>
+    Public Sub Open_AnElementWhoseFrameIsGoneShowsTheMessageAndFallsBackToTheLayout()
+        Dim pDocument As IMxDocument = SampleDocument.Open()
+        Dim pGridLabel As IElement = Element(pDocument, "Grid Label")
+        SelriNex(pGridLabel, "SeriesTextProperties").SetProperty("MapSeriesFrameName", "Removed Map")
+        Dim sTitle As String = Nothing
+        WhenDialogOpens(Sub(pDialog)
+                            sTitle = pDialog.Text
+                            pDialog.Controls.OfType(Of Button)().First().PerformClick()
+                        End Sub)
+        Dim pWindow As Form = OpenWindow(pGridLabel)
+        Dim pPage As SeriesTextPropertyPage = Page(pWindow)
+        Assert.Equal("Map Series Not Found!", sTitle)
+        Assert.True(pPage.OptTextSourceLayout.Checked)
+        Assert.Equal("<None>", pPage.cmbMapSeriesFrame.Text)
+        pWindow.Close()
+    End Sub
+
+    <Fact>
     Public Sub Edit_WritesTheWorkingCopyMarksThePageDirtyAndTellsTheSite()
         Dim pDocument As IMxDocument = SampleDocument.Open()
         Dim pGridLabel As IElement = Element(pDocument, "Grid Label")

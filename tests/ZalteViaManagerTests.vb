@@ -66,11 +66,15 @@ Public Class ZalteViaManagerTests
         Dim pDocument As IMxDocument = SampleDocument.Open()
         Dim pManager As New ZalteViaManager
         Dim pGridLabel As IElement = Element(pDocument, "Grid Label")
-        SelriNex(pGridLabel, "SeriesTextProperties").SetProperty("MapSeriesFrameName", "Nowhere")
-        Assert.Contains("DataFrame Not found.", Errors(Sub() pManager.SetTextElement(pGridLabel)))
+        SelriNex(pGridLabel, "SeriesTextProperties").SetProperty("MapSeriesFrameName", "Removed Map")
+        Assert.Contains("Parent Map Series Frame no longer exists in Layout.", Errors(Sub() pManager.SetTextElement(pGridLabel)))
         Assert.ThrowsAny(Of Exception)(Function() pManager.TextSourceType)
+        Assert.False(pManager.CanDrawText(pGridLabel))
 
         Dim pIndexLabel As IElement = Element(pDocument, "Index Label")
+        SelriNex(pIndexLabel, "SeriesTextProperties").SetProperty("SeriesIndexElementName", "Removed Index")
+        Assert.Contains("Parent Series Index Element no longer exists in Layout.", Errors(Sub() pManager.SetTextElement(pIndexLabel)))
+        Assert.False(pManager.CanDrawText(pIndexLabel))
         SelriNex(pIndexLabel, "SeriesTextProperties").SetProperty("SeriesIndexElementName", "Page Label")
         Assert.Contains("Parent Series Index Element has no series properties.", Errors(Sub() pManager.SetTextElement(pIndexLabel)))
 
