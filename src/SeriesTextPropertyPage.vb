@@ -507,7 +507,6 @@ Partial Public Class SeriesTextPropertyPage
         Dim pMSMgr As MLCMapSeries.MLCMapSeriesManager
         Dim pTHMgr As MLCThemes.MLCThematicSeriesManager
         Dim pIndexMgr As MLCSeriesIndex.MLCSeriesIndexManager
-        Dim pType As Type
         Dim sName As String
         Dim bDoExtraction As Object
         Dim lPageNumber As Integer
@@ -985,7 +984,6 @@ Partial Public Class SeriesTextPropertyPage
 
     Private Sub cmdExpression_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdExpression.Click
         Dim vTable As Object
-        Dim pType As Type
         Dim pObject As Object
         Dim pApp As IApplication
         Dim pDisplayTable As IDisplayTable
