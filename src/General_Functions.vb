@@ -611,7 +611,8 @@ Partial Module General_Functions
                     asInt = False  'we already know it isn't an integer
                 Else
                     ' if it is a numeric, then check to make sure that the string doesn't have a decimal or comma
-                    If InStr(1, newStrings(m), ".", CompareMethod.Text) > 0 Or InStr(1, newStrings(m), ",", CompareMethod.Text) > 0 Then
+                    ' and that it parses as an Integer: IsNumeric also takes "1E3" and numbers past the Int32 range
+                    If InStr(1, newStrings(m), ".", CompareMethod.Text) > 0 Or InStr(1, newStrings(m), ",", CompareMethod.Text) > 0 Or Not Integer.TryParse(newStrings(m), 0) Then
                         asInt = False 'probably a decimal
                     End If
                 End If
@@ -628,8 +629,7 @@ Partial Module General_Functions
 
                 'populate the array
                 For m = newStrings.GetLowerBound(0) To newStrings.GetUpperBound(0)
-                    ' Integer.Parse throws on values outside the Int32 range even though IsNumeric
-                    ' accepts them.
+                    ' Every entry passed Integer.TryParse above, so Integer.Parse does not throw.
                     intArray(m) = Integer.Parse(newStrings(m))
                 Next
 

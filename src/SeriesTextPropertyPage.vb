@@ -905,7 +905,8 @@ Partial Public Class SeriesTextPropertyPage
         '   Wrap Length
         If IsNumeric(txtWrapLength.Text) Then
             If Int(Val(txtWrapLength.Text)) > 0 Then
-                m_SeriesTextProperties.SetProperty("WrapLength", Int(Val(txtWrapLength.Text)))
+                ' The page and the manager read the length back as a Short, so it is stored as at most 32767.
+                m_SeriesTextProperties.SetProperty("WrapLength", Math.Min(Int(Val(txtWrapLength.Text)), Short.MaxValue))
             Else
                 m_SeriesTextProperties.SetProperty("WrapLength", 0)
             End If

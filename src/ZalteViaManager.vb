@@ -106,19 +106,22 @@ Public Class ZalteViaManager
     m_pFeature = Nothing
     m_pFeatureLayer = Nothing
     m_bTextElementSet = False
+    m_bCanDrawText = False
     '*** MAP SERIES OBECTS ***********************************************************************************************
     m_pMapSeriesManager = Nothing
     m_pSeriesMapFrame = Nothing
     '*** THEMATIC SERIES OBJECTS *****************************************************************************************
-    m_pMapSeriesManager = Nothing
+    m_pThematicSeriesManager = Nothing
     '*** SERIES INDEX OBECTS *********************************************************************************************
-    m_pSeriesMapFrame = Nothing
+    m_pSeriesIndexManager = Nothing
+    m_pSeriesIndexElement = Nothing
 
   End Sub
 
   ''' <summary>
   ''' This reads the element's series properties and resolves their parent frame or index element,
-  ''' keeping its manager for drawing. Failures are shown as a dialog and never rethrown.
+  ''' keeping its manager for drawing. Failures are shown as a dialog and never rethrown, and leave
+  ''' the element not set.
   ''' </summary>
   Public Sub SetTextElement(ByRef TextElement As ITextElement)
     Try
@@ -287,6 +290,7 @@ Public Class ZalteViaManager
       ' stored CanDrawText flag, which the branches above do not read.
       m_bCanDrawText = CanDrawText(m_pTextElement)
     Catch ex As Exception
+      m_bTextElementSet = False
       ShowDialog("An error has occured while attempting read series text element properties." & vbCrLf, "", "", ex, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, UserErrorDefaultButton.Default)
     End Try
   End Sub
@@ -456,6 +460,9 @@ Public Class ZalteViaManager
       If Not m_bTextElementSet Then
         Err.Raise(vbObjectError + 513, "ZalteViaManager.SetTextToPageNumber", "TextElement has not been set.")
       End If
+      ' An element that is set but not drawable (linked to "<None>") has no manager of its own, so
+      ' no page is drawn for it.
+      If Not m_bCanDrawText Then Exit Sub
 
       '*** IF THIS IS A SERIES MAP FRAME TEXT ELEMENT ***
       '*** CHECK TO MAKE SURE PAGE EXISTS WITHIN CURRENT RANGE OF PAGES

@@ -128,6 +128,12 @@ Public Class SeriesTextPropertyPageTests
         Button(pWindow, "cmdApply").PerformClick()
         pProperties = SelriNex(pGridLabel, "SeriesTextProperties")
         Assert.Equal("Street Index|True|False|True|12", Joined(pProperties, "SeriesIndexElementName", "CanDrawText", "HideText", "WrapText", "WrapLength"))
+
+        '*** A WRAP LENGTH PAST WHAT THE PAGE READS BACK IS STORED AS THE LARGEST IT READS, AND THE PAGE OPENS AGAIN
+        pPage.txtWrapLength.Text = "40000"
+        Button(pWindow, "cmdOK").PerformClick()
+        pWindow = OpenWindow(pGridLabel)
+        Assert.Equal("32767", Page(pWindow).txtWrapLength.Text)
         pWindow.Close()
     End Sub
 

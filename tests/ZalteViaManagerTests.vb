@@ -54,11 +54,15 @@ Public Class ZalteViaManagerTests
     Public Sub SetTextElement_LinkedToNoneIsSetButNotDrawable()
         Dim pDocument As IMxDocument = SampleDocument.Open()
         Dim pGridLabel As IElement = Element(pDocument, "Grid Label")
-        SelriNex(pGridLabel, "SeriesTextProperties").SetProperty("MapSeriesFrameName", "<None>")
         Dim pManager As New ZalteViaManager
+        pManager.SetTextElement(pGridLabel)
+        SelriNex(pGridLabel, "SeriesTextProperties").SetProperty("MapSeriesFrameName", "<None>")
         Assert.Equal("", Errors(Sub() pManager.SetTextElement(pGridLabel)))
         Assert.False(pManager.CanDrawText(pGridLabel))
         Assert.ThrowsAny(Of Exception)(Function() pManager.TextSourceType)
+        '*** NO PAGE IS DRAWN, NOT EVEN FROM THE FRAME THAT THE MANAGER WAS SET TO BEFORE
+        Assert.Equal("", Errors(Sub() pManager.SetTextToPageNumber(3)))
+        Assert.Equal("Grid Label", CType(pGridLabel, ITextElement).Text)
     End Sub
 
     <Fact>
@@ -66,9 +70,13 @@ Public Class ZalteViaManagerTests
         Dim pDocument As IMxDocument = SampleDocument.Open()
         Dim pManager As New ZalteViaManager
         Dim pGridLabel As IElement = Element(pDocument, "Grid Label")
+        '*** SET ONCE, THEN FAILING: THE ELEMENT IS NO LONGER SET
+        pManager.SetTextElement(pGridLabel)
         SelriNex(pGridLabel, "SeriesTextProperties").SetProperty("MapSeriesFrameName", "Removed Map")
         Assert.Contains("Parent Map Series Frame no longer exists in Layout.", Errors(Sub() pManager.SetTextElement(pGridLabel)))
         Assert.ThrowsAny(Of Exception)(Function() pManager.TextSourceType)
+        Assert.Contains("TextElement has not been set.", Errors(Sub() pManager.SetTextToPageNumber(3)))
+        Assert.Equal("Grid Label", CType(pGridLabel, ITextElement).Text)
         Assert.False(pManager.CanDrawText(pGridLabel))
 
         Dim pIndexLabel As IElement = Element(pDocument, "Index Label")
@@ -104,6 +112,9 @@ Public Class ZalteViaManagerTests
         Dim pGridLabel As IElement = Element(pDocument, "Grid Label")
         '*** THE SERIES STARTS AT PAGE 2; ADJACENT PAGES ARE SORTED AS NUMBERS
         Assert.Equal("Grid A2 (Old Town), page 3; next to 4, 9, 10", Draw(pGridLabel, 3))
+        '*** A NUMBER PAST THE INTEGER RANGE, OR IN SCIENTIFIC NOTATION: SORTED AS STRINGS
+        SelriNex(Element(pDocument, "Grid Map"), "MapSeriesProperties").SetProperty("AdjacentAll", "4, 99999999999, 1E3")
+        Assert.Equal("Grid A2 (Old Town), page 3; next to 1E3, 4, 99999999999", Draw(pGridLabel, 3))
 
         SelriNex(pGridLabel, "SeriesTextProperties").SetProperty("SeriesText", "$$FRAME_NAME $$BOOK_PAGE_NUMBER $$ADJACENT_PAGE_TOP")
         Assert.Equal("Grid Map 5 4", Draw(pGridLabel, 3))
