@@ -10,7 +10,7 @@ Imports ESRI.ArcGIS.ADF.CATIDs
 Imports ESRI.ArcGIS.ADF
 Partial Module General_Functions
 
-#Region "Functions?"
+#Region "Functions"
     Public Declare Function GetDeviceCaps Lib "gdi32" (ByVal hDC As Integer, ByVal nIndex As Integer) As Integer
 
     '----------------------------------------------------------------------------------------
@@ -58,19 +58,19 @@ Partial Module General_Functions
 
             ' Inset applied to the drawing envelope; with 0 the envelope spans the full bitmap
             ' width.
-            Dim pBorderSize As Integer = 0 'set this value
+            Dim iBorderSize As Integer = 0 'set this value
             'size the env according to the symbol type
             Dim pEnv As IEnvelope = New EnvelopeClass
             If TypeOf symbol Is IMarkerSymbol Then
                 ' Marker, text and line symbols get the upper band from (height - border) / 2 to
                 ' height - border. "/" gives a Double, so a height of 41 yields a YMin of 20.5.
-                pEnv.PutCoords(pBorderSize, (height - pBorderSize) / 2, width - pBorderSize, height - pBorderSize) ' Provide a buffer around the symbol in the DC
+                pEnv.PutCoords(iBorderSize, (height - iBorderSize) / 2, width - iBorderSize, height - iBorderSize) ' Provide a buffer around the symbol in the DC
             ElseIf TypeOf symbol Is ITextSymbol Then
-                pEnv.PutCoords(pBorderSize, (height - pBorderSize) / 2, width - pBorderSize, height - pBorderSize) ' Provide a buffer around the symbol in the DC
+                pEnv.PutCoords(iBorderSize, (height - iBorderSize) / 2, width - iBorderSize, height - iBorderSize) ' Provide a buffer around the symbol in the DC
             ElseIf TypeOf symbol Is ILineSymbol Or TypeOf symbol Is ITextSymbol Then
-                pEnv.PutCoords(pBorderSize, (height - pBorderSize) / 2, width - pBorderSize, height - pBorderSize) ' Provide a buffer at the top and the bottom of the line symbol in the DC
+                pEnv.PutCoords(iBorderSize, (height - iBorderSize) / 2, width - iBorderSize, height - iBorderSize) ' Provide a buffer at the top and the bottom of the line symbol in the DC
             Else
-                pEnv.PutCoords(pBorderSize, pBorderSize, width - pBorderSize, height - pBorderSize) ' 0, 0 is the upper left hand corner of the client area.
+                pEnv.PutCoords(iBorderSize, iBorderSize, width - iBorderSize, height - iBorderSize) ' 0, 0 is the upper left hand corner of the client area.
             End If
 
             ' Create a transformation.
@@ -116,10 +116,10 @@ Partial Module General_Functions
         ElseIf TypeOf pSymbol Is ESRI.ArcGIS.Display.ILineSymbol Or TypeOf pSymbol Is ESRI.ArcGIS.Display.ITextSymbol Then
             ' Line and text symbols are drawn along the envelope's bottom edge: (0, 20) to (100,
             ' 20) for the same 100 x 40 bitmap.
-            Dim qPolylin As IPolyline = New PolylineClass
-            qPolylin.FromPoint = pEnvelope.LowerLeft
-            qPolylin.ToPoint = pEnvelope.LowerRight
-            qGeometry = qPolylin
+            Dim pPolyline As IPolyline = New PolylineClass
+            pPolyline.FromPoint = pEnvelope.LowerLeft
+            pPolyline.ToPoint = pEnvelope.LowerRight
+            qGeometry = pPolyline
         Else
             ' Any other symbol, such as a fill, is drawn over the whole envelope.
             qGeometry = pEnvelope
@@ -196,17 +196,17 @@ Partial Module General_Functions
             Exit Function
         End If
 
-        Dim pSelriNexProps As IPropertySet
+        Dim pHostPropSet As IPropertySet
         ' Only a property set can hold the SelriNexProperties entry; any other CustomProperty value
         ' gives False.
         If TypeOf pElementProps.CustomProperty Is IPropertySet Then
-            pSelriNexProps = pElementProps.CustomProperty
+            pHostPropSet = pElementProps.CustomProperty
             ' This handler stays active until the On Error GoTo 0 after End If, so any failure in
             ' the lookup below just leaves the result False.
             On Error Resume Next
-            Dim pSeriesTextProps As IPropertySet = pSelriNexProps.GetProperty("SelriNexProperties")
-            If TypeName(pSeriesTextProps) <> "Nothing" Then
-                If TypeOf pSelriNexProps.GetProperty("SelriNexProperties") Is IPropertySet Then
+            Dim pSelriNexProps As IPropertySet = pHostPropSet.GetProperty("SelriNexProperties")
+            If TypeName(pSelriNexProps) <> "Nothing" Then
+                If TypeOf pHostPropSet.GetProperty("SelriNexProperties") Is IPropertySet Then
 
                     HasSelriNexProperties = True
                 End If
@@ -313,28 +313,20 @@ Partial Module General_Functions
     ' FUNCTION: FindMap
     ' PURPOSE: Find a Map object with the given name in an ArcMap Document
     ' INPUT: pDoc   The ArcMap Document to search for map
-    '          MapName  Name of map to find
+    '          sFrameName  Name of map to find
     ' OUTPUT: Returns ESRI.ArcGIS.Carto.Map if found, otherwise return nothing
     '-----------------------------------------------------------------------------
-    ' FUNCTION: FindMap
-    'PURPOSE: Find a map with the given Name, in a givenesri.arcgiss.arcmap document.
-    '--------------------------------------------------------------------------
-    Public Function FindMap(ByRef pDoc As esri.arcgis.arcmapui.IMxDocument, ByRef sFrameName As String) As esri.arcgis.carto.IMap
-        Dim pMap As esri.arcgis.carto.IMap
-        Dim bFound As esri.arcgis.carto.IMap
+    Public Function FindMap(ByRef pDoc As ESRI.ArcGIS.ArcMapUI.IMxDocument, ByRef sFrameName As String) As ESRI.ArcGIS.Carto.IMap
+        Dim pMap As ESRI.ArcGIS.Carto.IMap
         Dim i As Integer
-        bFound = Nothing
+        pMap = Nothing
         ' The first map with a matching name wins; Nothing is returned when none matches.
         For i = 0 To pDoc.Maps.Count - 1
             If pDoc.Maps.Item(i).Name = sFrameName Then
-                bFound = pDoc.Maps.Item(i)
+                pMap = pDoc.Maps.Item(i)
                 Exit For
             End If
         Next
-
-        If Not bFound Is Nothing Then
-            pMap = bFound
-        End If
 
         FindMap = pMap
     End Function
@@ -487,16 +479,16 @@ Partial Module General_Functions
 
 
     '****************************************************************************************
-    'Procedure:Function ParsePath(strPath As String, lngPart As String) As String
+    'Procedure:Function ParsePath(strPath As String, strPart As String) As String
     'Purpose:Function to return part of a file path
-    'Input:String strPath, String lngPart
-    'Output:String representing the part of the file path specified by lngPart.
+    'Input:String strPath, String strPart
+    'Output:String representing the part of the file path specified by strPart.
     '----------------------------------------------------------------------------------------
     'This function will take a filename and return either the Filename, Path, Drive or Extension
-    'depending on what the second parameter is set to.  The lngPart parameter is one of the
+    'depending on what the second parameter is set to.  The strPart parameter is one of the
     'strings FILE_ONLY, PATH_ONLY, DRIVE_ONLY or FILEEXT_ONLY.
     '****************************************************************************************
-    Public Function ParsePath(ByRef strPath As String, ByRef lngPart As String) As String
+    Public Function ParsePath(ByRef strPath As String, ByRef strPart As String) As String
         Dim lngSlash As Integer
         Dim blnDot As Boolean
         Dim strResult As String
@@ -506,7 +498,7 @@ Partial Module General_Functions
         ' A dot counts only after the last backslash, so "C:\data.v1\plan" has no extension.
         ' Forward slashes are not treated as separators.
         blnDot = (InStrRev(strPath, ".", -1) > lngSlash)
-        Select Case lngPart
+        Select Case strPart
             'Filename only
             Case "FILE_ONLY"
                 If blnDot = True Then
@@ -556,8 +548,8 @@ Partial Module General_Functions
     ' inputs
     ' 	pPropertySet (IPropertySet)   propertyset to search
     ' 	 pItem (Object)   item to search for
-    ' 	AsKey (Boolean)   If the ByKey is set to True, then search in PropertieSet.GetAllProperties.Keys
-    '                             (I.E. search for the item as a key).  If ByKey set to false,
+    ' 	AsKey (Boolean)   If AsKey is set to True, then search in PropertieSet.GetAllProperties.Keys
+    '                             (I.E. search for the item as a key).  If AsKey is set to False,
     '                             then search in PropertySet.GetAllProperties.Items.
     '                             (I.E. search for the item as a property value)
     'output
