@@ -54,7 +54,7 @@ Public Class ZalteViaManager
   Private m_bTextElementSet As Boolean = False
   Private m_pTextElement As ITextElement
   Private m_lPageCount As Integer
-  Private SeriesTextProperties As IPropertySet
+  Private m_pSeriesTextProperties As IPropertySet
   Private m_pFeatureLayer As IFeatureLayer
   Private m_pFeature As IFeature
   '*** ONE OF THE THINGS THAT COULD HAPPEN ON ANY GIVEN TIME IS THAT THE OBJECTS
@@ -101,7 +101,7 @@ Public Class ZalteViaManager
   '***************************************************************************************************************************
   Public Sub Reset()
     '*** INITIALIZE OBECTS ***********************************************************************************************
-    SeriesTextProperties = Nothing
+    m_pSeriesTextProperties = Nothing
     m_pTextElement = Nothing
     m_pFeature = Nothing
     m_pFeatureLayer = Nothing
@@ -146,14 +146,14 @@ Public Class ZalteViaManager
       Dim pElementProperties As IElementProperties = pElement
       Dim pPropertySet As IPropertySet = pElementProperties.CustomProperty
       Dim pSelriNexProperties As IPropertySet = pPropertySet.GetProperty("SelriNexProperties")
-      SeriesTextProperties = pSelriNexProperties.GetProperty("SeriesTextProperties")
-      m_sTextSourceType = SeriesTextProperties.GetProperty("TextSourceType")
-      m_sMapSeriesFrameName = SeriesTextProperties.GetProperty("MapSeriesFrameName")
-      m_sSeriesIndexElementName = SeriesTextProperties.GetProperty("SeriesIndexElementName")
-      m_sSeriesText = SeriesTextProperties.GetProperty("SeriesText")
-      m_bHideText = SeriesTextProperties.GetProperty("HideText")
+      m_pSeriesTextProperties = pSelriNexProperties.GetProperty("SeriesTextProperties")
+      m_sTextSourceType = m_pSeriesTextProperties.GetProperty("TextSourceType")
+      m_sMapSeriesFrameName = m_pSeriesTextProperties.GetProperty("MapSeriesFrameName")
+      m_sSeriesIndexElementName = m_pSeriesTextProperties.GetProperty("SeriesIndexElementName")
+      m_sSeriesText = m_pSeriesTextProperties.GetProperty("SeriesText")
+      m_bHideText = m_pSeriesTextProperties.GetProperty("HideText")
 
-      lVersion = SeriesTextProperties.GetProperty("Version")
+      lVersion = m_pSeriesTextProperties.GetProperty("Version")
       ' Version 1 properties predate thematic frames and wrapping, so defaults apply: no thematic
       ' frame, no wrap, and a wrap length of 30. A version below 1 leaves these three fields
       ' holding their values from an earlier call.
@@ -162,9 +162,9 @@ Public Class ZalteViaManager
         m_bWrapText = False
         m_iWrapLength = 30
       ElseIf lVersion >= 2 Then
-        m_sThematicSeriesFrameName = CStr(SeriesTextProperties.GetProperty("ThematicSeriesFrameName"))
-        m_bWrapText = CBool(SeriesTextProperties.GetProperty("WrapText"))
-        m_iWrapLength = CShort(SeriesTextProperties.GetProperty("WrapLength"))
+        m_sThematicSeriesFrameName = CStr(m_pSeriesTextProperties.GetProperty("ThematicSeriesFrameName"))
+        m_bWrapText = CBool(m_pSeriesTextProperties.GetProperty("WrapText"))
+        m_iWrapLength = CShort(m_pSeriesTextProperties.GetProperty("WrapLength"))
       End If
 
       '** DETERMINE IF THE PARENT "SOURCE" OF THE TEXT ELEMENTs PROPERTIES EXISTS AND
@@ -319,14 +319,14 @@ Public Class ZalteViaManager
       Dim pPropertySet As IPropertySet = pElementProperties.CustomProperty
       Dim pSelriNexProperties As IPropertySet = pPropertySet.GetProperty("SelriNexProperties")
       Dim sTextSourceType, sMapSeriesFrameName, sThematicSeriesFrameName, sIndexElementName, sSeriesText As String
-      Dim bCanDrawMyText As Boolean
+      Dim bStoredCanDrawText As Boolean
       Dim pSeriesTextProperties As IPropertySet = pSelriNexProperties.GetProperty("SeriesTextProperties")
       '*** GET ALL NEEDED INFO FROM TEXT ELEMENT ***************************************************
       sTextSourceType = pSeriesTextProperties.GetProperty("TextSourceType")
       sMapSeriesFrameName = pSeriesTextProperties.GetProperty("MapSeriesFrameName")
       sIndexElementName = pSeriesTextProperties.GetProperty("SeriesIndexElementName")
       sSeriesText = pSeriesTextProperties.GetProperty("SeriesText")
-      bCanDrawMyText = pSeriesTextProperties.GetProperty("CanDrawText")
+      bStoredCanDrawText = pSeriesTextProperties.GetProperty("CanDrawText")
       lVersion = pSeriesTextProperties.GetProperty("Version")
       ' A version below 1 leaves the thematic frame name unassigned. It is only read again on the
       ' thematic branch, which rereads it from the properties.
@@ -343,7 +343,7 @@ Public Class ZalteViaManager
       pApplication = objAppRef
       pMxDoc = CType(pApplication.Document, IMxDocument)
       '***************************************************************************************************
-      Dim m_pSeriesMapFrame As IMapFrame
+      Dim pSeriesMapFrame As IMapFrame
       '*** DETERMINE IF THE PARENT "SOURCE" OF THE TEXT ELEMENTs PROPERTIES EXISTS AND
       '** ABLE TO FIND THE CURRENT PAGE NUMBER BASED UPON THIS TEXT ELEMENT'S PROPERTIES
       If sTextSourceType = "Layout" Then
@@ -351,23 +351,21 @@ Public Class ZalteViaManager
         ElseIf sTextSourceType = "MapSeriesFrame" Then
           ' When the stored CanDrawText flag is False, a series source is never drawable, whatever
           ' the state of its frame or index.
-          If bCanDrawMyText = True Then
+          If bStoredCanDrawText = True Then
             sMapSeriesFrameName = CStr(pSeriesTextProperties.GetProperty("MapSeriesFrameName"))
             If sMapSeriesFrameName = "<None>" Then
               bCanDrawText = False
             Else
-              ' m_pSeriesMapFrame here is the local declared above, so this check never changes
-              ' the class field.
-              m_pSeriesMapFrame = FindDataFrame(pMxDoc, sMapSeriesFrameName)
-              If m_pSeriesMapFrame Is Nothing Then
+              pSeriesMapFrame = FindDataFrame(pMxDoc, sMapSeriesFrameName)
+              If pSeriesMapFrame Is Nothing Then
                 bCanDrawText = False
               Else
                 Dim pMapSeriesManager As New MLCMapSeriesManager
                 pMapSeriesManager.Reset()
-                If Not pMapSeriesManager.IsMapSeriesFrame(m_pSeriesMapFrame) Then
+                If Not pMapSeriesManager.IsMapSeriesFrame(pSeriesMapFrame) Then
                   bCanDrawText = False
                 Else
-                  If Not pMapSeriesManager.CanDrawPages(m_pSeriesMapFrame) Then
+                  If Not pMapSeriesManager.CanDrawPages(pSeriesMapFrame) Then
                     bCanDrawText = False
                   Else
                     '*** READY TO GO ... CAN DRAW TEXT FROM THIS MAP SERIES FRAME ******************
@@ -379,22 +377,22 @@ Public Class ZalteViaManager
 
           End If 'IF CANDRAWTEXT FLAG IS TRUE
         ElseIf sTextSourceType = "ThematicSeriesFrame" Then
-          If bCanDrawMyText = True Then
+          If bStoredCanDrawText = True Then
             sThematicSeriesFrameName = CStr(pSeriesTextProperties.GetProperty("ThematicSeriesFrameName"))
             If sThematicSeriesFrameName = "<None>" Then
               bCanDrawText = False
             Else
-              m_pSeriesMapFrame = FindDataFrame(pMxDoc, sThematicSeriesFrameName)
-              If m_pSeriesMapFrame Is Nothing Then
+              pSeriesMapFrame = FindDataFrame(pMxDoc, sThematicSeriesFrameName)
+              If pSeriesMapFrame Is Nothing Then
                 bCanDrawText = False
               Else
                 Dim pThematicSeriesManager As New MLCThematicSeriesManager
                 pThematicSeriesManager.Reset()
 
-                If Not pThematicSeriesManager.IsThematicSeriesFrame(m_pSeriesMapFrame) Then
+                If Not pThematicSeriesManager.IsThematicSeriesFrame(pSeriesMapFrame) Then
                   bCanDrawText = False
                 Else
-                  If Not pThematicSeriesManager.CanDrawThemes(m_pSeriesMapFrame) Then
+                  If Not pThematicSeriesManager.CanDrawThemes(pSeriesMapFrame) Then
                     bCanDrawText = False
                   Else
                     '*** READY TO GO ... CAN DRAW TEXT FROM THIS THEMATIC SERIES FRAME ******************
@@ -406,7 +404,7 @@ Public Class ZalteViaManager
             End If 'IF VALID THEMATIC SERIES FRAME IS SPECIFIED IN SERIES PROPERTIES
           End If 'IF CANDRAW TEXT FLAG IS TRUE
         ElseIf sTextSourceType = "SeriesIndexElement" Then
-          If bCanDrawMyText = True Then
+          If bStoredCanDrawText = True Then
             If sIndexElementName = "<None>" Then
               bCanDrawText = False
             Else
@@ -828,7 +826,7 @@ Public Class ZalteViaManager
 
     Dim v As Object
     Dim sPageTemplateKeys As String
-    Dim lPageNumberArray() As String
+    Dim sKeyAndPageNumber() As String
 
     Dim pBookLayoutManager As MLCBookLayoutManager
     Dim oColSectionPageTemplateKeys As Collection
@@ -854,9 +852,9 @@ Public Class ZalteViaManager
       For v = 1 To oColSectionPageTemplateKeys.Count
         sPageTemplateKeys = oColSectionPageTemplateKeys.Item(v)
         '*** KEY AND PAGE NUMBER ARE SEPARATED BY "$"
-        lPageNumberArray = Split(sPageTemplateKeys, "$")
-        sPageTemplateKeys = lPageNumberArray(0)
-        lTemplatePageNumber = lPageNumberArray(1)
+        sKeyAndPageNumber = Split(sPageTemplateKeys, "$")
+        sPageTemplateKeys = sKeyAndPageNumber(0)
+        lTemplatePageNumber = sKeyAndPageNumber(1)
         ' A key matches only when both the layout key and the page number match. The first match
         ' wins, and its 1-based position in the list becomes the bias.
         If sPageTemplateKeys = sFocusLayoutKey And lTemplatePageNumber = lPageNumber Then
@@ -886,12 +884,12 @@ Public Class ZalteViaManager
       pCollection.Add(sFocusLayoutName, "TEMPLATE_NAME")
     End If
 
-    Dim sThematicSeriesLabel As String
-    Dim sThematicSeriesIndexLabel As String
+    Dim sExpressionToVerify As String
+    Dim sLabelExpression As String
     ' Both variables start as the same stored series text. One is passed to VerifyExpression and
     ' the other to MakeLabel.
-    sThematicSeriesLabel = m_sSeriesText
-    sThematicSeriesIndexLabel = m_sSeriesText
+    sExpressionToVerify = m_sSeriesText
+    sLabelExpression = m_sSeriesText
 
     Dim sLabel As String
     Dim pTable As ITable
@@ -924,15 +922,15 @@ Public Class ZalteViaManager
       Else
         pElement = m_pTextElement
         pElementProperties = pElement
-        sThematicSeriesIndexLabel = pElementProperties.Name
-        sLabel = sThematicSeriesIndexLabel
+        sLabelExpression = pElementProperties.Name
+        sLabel = sLabelExpression
       End If
     Else
       ' The expression is checked against the page table. An expression that fails the check gives
       ' an empty label rather than an error.
-      bHasExpression = m_pExpressionEvaluator.VerifyExpression(pTable, sThematicSeriesLabel)
+      bHasExpression = m_pExpressionEvaluator.VerifyExpression(pTable, sExpressionToVerify)
       If bHasExpression Then
-        sLabel = m_pExpressionEvaluator.MakeLabel(pTable, pRow, sThematicSeriesIndexLabel, pCollection)
+        sLabel = m_pExpressionEvaluator.MakeLabel(pTable, pRow, sLabelExpression, pCollection)
       Else
         sLabel = ""
       End If
@@ -986,19 +984,19 @@ Public Class ZalteViaManager
 
     Dim v As Object
     Dim sPageTemplateKeys As String
-    Dim lPageNumberArray() As String
+    Dim sKeyAndPageNumber() As String
 
     Dim pBookLayoutManager As MLCBookLayoutManager
     Dim oColSectionPageTemplateKeys As Collection
 
-    Dim sThematicSeriesLabel As String
-    Dim sThematicSeriesIndexLabel As String
-    sThematicSeriesLabel = m_sSeriesText
-    sThematicSeriesIndexLabel = m_sSeriesText
+    Dim sExpressionToVerify As String
+    Dim sLabelExpression As String
+    sExpressionToVerify = m_sSeriesText
+    sLabelExpression = m_sSeriesText
 
     ' This check runs with no table, so the expression has no layer fields to resolve against. A
     ' failed check returns empty text before any page value is gathered.
-    bHasExpression = m_pExpressionEvaluator.VerifyExpression(Nothing, sThematicSeriesLabel)
+    bHasExpression = m_pExpressionEvaluator.VerifyExpression(Nothing, sExpressionToVerify)
     If Not bHasExpression Then
       GetLayoutLabelText = ""
     Else
@@ -1025,9 +1023,9 @@ Public Class ZalteViaManager
         For v = 1 To oColSectionPageTemplateKeys.Count
           sPageTemplateKeys = oColSectionPageTemplateKeys.Item(v)
           '*** KEY AND PAGE NUMBER ARE SEPARATED BY "$"
-          lPageNumberArray = Split(sPageTemplateKeys, "$")
-          sPageTemplateKeys = lPageNumberArray(0)
-          lTemplatePageNumber = lPageNumberArray(1)
+          sKeyAndPageNumber = Split(sPageTemplateKeys, "$")
+          sPageTemplateKeys = sKeyAndPageNumber(0)
+          lTemplatePageNumber = sKeyAndPageNumber(1)
           If sPageTemplateKeys = sFocusLayoutKey And lTemplatePageNumber = lPageNumber Then
             lPageBias = v
             Exit For
@@ -1087,7 +1085,7 @@ Public Class ZalteViaManager
       End If
       '*** MAKE LAYOUT LABEL
       Dim sLabel As String
-      sLabel = m_pExpressionEvaluator.MakeLabel(Nothing, Nothing, sThematicSeriesIndexLabel, pCollection)
+      sLabel = m_pExpressionEvaluator.MakeLabel(Nothing, Nothing, sLabelExpression, pCollection)
       GetLayoutLabelText = sLabel
     End If
   End Function
@@ -1139,17 +1137,17 @@ Public Class ZalteViaManager
 
     Dim v As Object
     Dim sPageTemplateKeys As String
-    Dim lPageNumberArray() As String
+    Dim sKeyAndPageNumber() As String
 
     Dim pBookLayoutManager As MLCBookLayoutManager
     Dim oColSectionPageTemplateKeys As Collection
 
-    Dim sThematicSeriesLabel As String
-    Dim sThematicSeriesIndexLabel As String
-    sThematicSeriesLabel = m_sSeriesText
-    sThematicSeriesIndexLabel = m_sSeriesText
+    Dim sExpressionToVerify As String
+    Dim sLabelExpression As String
+    sExpressionToVerify = m_sSeriesText
+    sLabelExpression = m_sSeriesText
 
-    bHasExpression = m_pExpressionEvaluator.VerifyExpression(Nothing, sThematicSeriesLabel)
+    bHasExpression = m_pExpressionEvaluator.VerifyExpression(Nothing, sExpressionToVerify)
     If Not bHasExpression Then
       GetSeriesIndexLabelText = ""
     Else
@@ -1164,8 +1162,8 @@ Public Class ZalteViaManager
           Dim pElementProperties As IElementProperties
           pElement = m_pTextElement
           pElementProperties = pElement
-          sThematicSeriesIndexLabel = pElementProperties.Name
-          GetSeriesIndexLabelText = sThematicSeriesIndexLabel
+          sLabelExpression = pElementProperties.Name
+          GetSeriesIndexLabelText = sLabelExpression
         End If
       Else
         '*** GET ALL THE INFO THAT'S NEEDED FOR THIS INDEX LISTING FOR THIS PAGE NUMBER
@@ -1176,8 +1174,8 @@ Public Class ZalteViaManager
         Dim sLastWord As String
         Dim sFirstChar As String
         Dim sLastChar As String
-        Dim s1stc As String
-        Dim s2ndc As String
+        Dim sFirst3Char As String
+        Dim sLast3Char As String
 
         '*** INDEX VALUES MAY CARRY A LEADING OR TRAILING BLANK ... TRIM THEM
         sFirstListing = Trim(m_pSeriesIndexManager.FirstListing(PageNumber))
@@ -1201,8 +1199,8 @@ Public Class ZalteViaManager
         sLastChar = Left(sLastListing, 1)
 
         ' Left returns the whole string when it is shorter than 3 characters, so "Oa" stays "Oa".
-        s1stc = Left(sFirstListing, 3)
-        s2ndc = Left(sLastListing, 3)
+        sFirst3Char = Left(sFirstListing, 3)
+        sLast3Char = Left(sLastListing, 3)
         pCollection.Add(sFirstListing, "FIRST_LISTING")
         pCollection.Add(sLastListing, "LAST_LISTING")
 
@@ -1211,8 +1209,8 @@ Public Class ZalteViaManager
 
         pCollection.Add(sFirstChar, "FIRST_CHAR")
         pCollection.Add(sLastChar, "LAST_CHAR")
-        pCollection.Add(s1stc, "FIRST_3CHAR")
-        pCollection.Add(s2ndc, "LAST_3CHAR")
+        pCollection.Add(sFirst3Char, "FIRST_3CHAR")
+        pCollection.Add(sLast3Char, "LAST_3CHAR")
 
         pCollection.Add(PageNumber, "PAGE_NUMBER")
         pCollection.Add(dDate, "DATE")
@@ -1251,9 +1249,9 @@ Public Class ZalteViaManager
         For v = 1 To oColSectionPageTemplateKeys.Count
           sPageTemplateKeys = oColSectionPageTemplateKeys.Item(v)
           '*** KEY AND PAGE NUMBER ARE SEPARATED BY "$"
-          lPageNumberArray = Split(sPageTemplateKeys, "$")
-          sPageTemplateKeys = lPageNumberArray(0)
-          lTemplatePageNumber = lPageNumberArray(1)
+          sKeyAndPageNumber = Split(sPageTemplateKeys, "$")
+          sPageTemplateKeys = sKeyAndPageNumber(0)
+          lTemplatePageNumber = sKeyAndPageNumber(1)
           If sPageTemplateKeys = sTemplateKey And lTemplatePageNumber = lPageNumber Then
             lPageBias = v
             Exit For
@@ -1275,7 +1273,7 @@ Public Class ZalteViaManager
 
         '*** MAKE INDEX LABEL
         Dim sLabel As String
-        sLabel = m_pExpressionEvaluator.MakeLabel(Nothing, Nothing, sThematicSeriesIndexLabel, pCollection)
+        sLabel = m_pExpressionEvaluator.MakeLabel(Nothing, Nothing, sLabelExpression, pCollection)
         GetSeriesIndexLabelText = sLabel
       End If
     End If
@@ -1326,17 +1324,17 @@ Public Class ZalteViaManager
 
     Dim v As Object
     Dim sPageTemplateKeys As String
-    Dim lPageNumberArray() As String
+    Dim sKeyAndPageNumber() As String
 
     Dim pBookLayoutManager As MLCBookLayoutManager
     Dim oColSectionPageTemplateKeys As Collection
 
-    Dim sThematicSeriesLabel As String
-    Dim sThematicSeriesIndexLabel As String
-    sThematicSeriesLabel = m_sSeriesText
-    sThematicSeriesIndexLabel = m_sSeriesText
+    Dim sExpressionToVerify As String
+    Dim sLabelExpression As String
+    sExpressionToVerify = m_sSeriesText
+    sLabelExpression = m_sSeriesText
 
-    bHasExpression = m_pExpressionEvaluator.VerifyExpression(Nothing, sThematicSeriesLabel)
+    bHasExpression = m_pExpressionEvaluator.VerifyExpression(Nothing, sExpressionToVerify)
     If Not bHasExpression Then
       GetThematicSeriesLabelText = ""
     Else
@@ -1378,9 +1376,9 @@ Public Class ZalteViaManager
         For v = 1 To oColSectionPageTemplateKeys.Count
           sPageTemplateKeys = oColSectionPageTemplateKeys.Item(v)
           '*** KEY AND PAGE NUMBER ARE SEPARATED BY "$"
-          lPageNumberArray = Split(sPageTemplateKeys, "$")
-          sPageTemplateKeys = lPageNumberArray(0)
-          lTemplatePageNumber = lPageNumberArray(1)
+          sKeyAndPageNumber = Split(sPageTemplateKeys, "$")
+          sPageTemplateKeys = sKeyAndPageNumber(0)
+          lTemplatePageNumber = sKeyAndPageNumber(1)
           If sPageTemplateKeys = sFocusLayoutKey And lTemplatePageNumber = lPageNumber Then
             lPageBias = v
             Exit For
@@ -1435,7 +1433,7 @@ Public Class ZalteViaManager
       End If
       '*** MAKE THEMATIC SERIES LABEL
       Dim sLabel As String
-      sLabel = m_pExpressionEvaluator.MakeLabel(Nothing, Nothing, sThematicSeriesIndexLabel, pCollection)
+      sLabel = m_pExpressionEvaluator.MakeLabel(Nothing, Nothing, sLabelExpression, pCollection)
       GetThematicSeriesLabelText = sLabel
     End If
 
@@ -1457,9 +1455,9 @@ Public Class ZalteViaManager
     Dim sLine As String
     Dim sLineBuffer As String
 
-    Dim iCombinedLineBufferLength As Object
+    Dim iCharPosition As Object
 
-    Dim iReference As Object
+    Dim iExpressionLength As Object
 
     '*** POSITION IN THE OUTPUT (sLine) WHERE THE CURRENT LINE STARTS, AFTER ITS LAST LINE BREAK
     Dim iMasterCurrentPointer As Object
@@ -1491,7 +1489,7 @@ Public Class ZalteViaManager
         '*** LOOP THRU CHARACTERS IN TOTAL EXPRESSION STRING
         '*** NEW LINE CHUNKS ARE DETERMINED BY ITERATIVE PARSING OF
         '*** EXPRESSION STRING DETERMINED BY INPUT WRAP LINE LENGTH
-        iReference = Len(sExpression)
+        iExpressionLength = Len(sExpression)
 
         '*** INIT LINE BUFFER PARAMETERS
         sLine = ""
@@ -1501,11 +1499,11 @@ Public Class ZalteViaManager
 
         '*** INIT LOOP COUNTER VARIABLES
         iMasterCurrentPointer = 0
-        iCombinedLineBufferLength = 1
+        iCharPosition = 1
 
         ' Mid is 1-based, so the counter starts at 1 and runs through the last character.
-        Do While iCombinedLineBufferLength <= iReference
-          sChar = Mid(sExpression, iCombinedLineBufferLength, 1)
+        Do While iCharPosition <= iExpressionLength
+          sChar = Mid(sExpression, iCharPosition, 1)
 
           '*** SEE IF WE FOUND A NEW LINE ($$NEWLINE IS CR + LF): THE LF BREAKS THE LINE
           If sChar = vbCr Or sChar = vbLf Then
@@ -1578,9 +1576,9 @@ Public Class ZalteViaManager
             End If
           End If
 
-          iCombinedLineBufferLength = iCombinedLineBufferLength + 1
+          iCharPosition = iCharPosition + 1
           bFirstCharacter = False
-          If iCombinedLineBufferLength <= 0 Then Exit Function
+          If iCharPosition <= 0 Then Exit Function
         Loop
       End If
 
