@@ -502,7 +502,6 @@ Partial Public Class SeriesTextPropertyPage
         Dim pEnumElement As IEnumElement
         Dim pElement As IElement
         Dim pElementProperties As IElementProperties
-        Dim pObject As Object
         Dim pMapFrame As IMapFrame
         Dim pMSMgr As MLCMapSeries.MLCMapSeriesManager
         Dim pTHMgr As MLCThemes.MLCThematicSeriesManager
@@ -522,8 +521,7 @@ Partial Public Class SeriesTextPropertyPage
 
 
         '*** Get the application and the document interfaces
-        pObject = CreateObject("esriFramework.AppRef")
-        pApp = pObject
+        pApp = CreateObject("esriFramework.AppRef")
         pMxDocument = pApp.Document
 
         '*** Initialize collections of applicable elements
@@ -985,7 +983,6 @@ Partial Public Class SeriesTextPropertyPage
 
     Private Sub cmdExpression_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdExpression.Click
         Dim vTable As Object
-        Dim pObject As Object
         Dim pApp As IApplication
         Dim pDisplayTable As IDisplayTable
         Dim pFds As IFeatureClass
@@ -1008,8 +1005,7 @@ Partial Public Class SeriesTextPropertyPage
         Dim TemplateMgr As MLCTOCLayouts.MLCTOCLayoutsManager = New MLCTOCLayouts.MLCTOCLayoutsManager
 
         '   Get the application
-        pObject = CreateObject("esriFramework.AppRef")
-        pApp = pObject
+        pApp = CreateObject("esriFramework.AppRef")
 
         '*** Setup calculation table for text source
         If m_sTextSourceType = "Layout" Then

@@ -128,14 +128,12 @@ Public Class ZalteViaManager
 
       Dim lVersion As Integer
       '***************************************************************************************************
-      Dim objAppRef As Object
       Dim pApplication As IApplication
       Dim pMxDoc As IMxDocument
       ' AppRef resolves to the running application, so this code works only inside the host
       ' application's process.
-      objAppRef = CreateObject("esriFramework.AppRef")
-      pApplication = objAppRef
-      pMxDoc = CType(pApplication.Document, IMxDocument)
+      pApplication = CreateObject("esriFramework.AppRef")
+      pMxDoc = pApplication.Document
       '***************************************************************************************************
       If Not HasSeriesTextProperties(TextElement) Then
         Err.Raise(vbObjectError + 513, "ZalteViaManager.SetTextElement", "Text element no longer has series properties.")
@@ -251,13 +249,12 @@ Public Class ZalteViaManager
           Exit Sub
         End If
 
-        Dim pASeriesIndexElement As IElement = FindElementByName(pMxDoc, m_sSeriesIndexElementName)
-        If pASeriesIndexElement Is Nothing Then
+        Dim pPossibleSeriesIndexElement As IElement = FindElementByName(pMxDoc, m_sSeriesIndexElementName)
+        If pPossibleSeriesIndexElement Is Nothing Then
           Err.Raise(vbObjectError + 513, "ZalteViaManager.SetTextElement", "Parent Series Index Element no longer exists in Layout.")
           m_bTextElementSet = False
           Exit Sub
         Else
-          Dim pPossibleSeriesIndexElement As IElement = pASeriesIndexElement
           ' Only a group element can carry series index properties, so any other element type is
           ' rejected before the index manager sees it.
           If Not TypeOf pPossibleSeriesIndexElement Is IGroupElement Then
@@ -296,11 +293,7 @@ Public Class ZalteViaManager
   End Sub
 
   Public Function IsSeriesTextElement(ByRef TextElement As ITextElement) As Boolean
-    Dim bIsSeriesTextElement As Boolean = False
-    If HasSeriesTextProperties(TextElement) Then
-      bIsSeriesTextElement = True
-    End If
-    Return bIsSeriesTextElement
+    Return HasSeriesTextProperties(TextElement)
   End Function
 
   ''' <summary>
@@ -336,12 +329,10 @@ Public Class ZalteViaManager
         sThematicSeriesFrameName = CStr(pSeriesTextProperties.GetProperty("ThematicSeriesFrameName"))
       End If
       '***************************************************************************************************
-      Dim objAppRef As Object
       Dim pApplication As IApplication
       Dim pMxDoc As IMxDocument
-      objAppRef = CreateObject("esriFramework.AppRef")
-      pApplication = objAppRef
-      pMxDoc = CType(pApplication.Document, IMxDocument)
+      pApplication = CreateObject("esriFramework.AppRef")
+      pMxDoc = pApplication.Document
       '***************************************************************************************************
       Dim pSeriesMapFrame As IMapFrame
       '*** DETERMINE IF THE PARENT "SOURCE" OF THE TEXT ELEMENTs PROPERTIES EXISTS AND
@@ -408,11 +399,10 @@ Public Class ZalteViaManager
             If sIndexElementName = "<None>" Then
               bCanDrawText = False
             Else
-              Dim pASeriesIndexElement As IElement = FindElementByName(pMxDoc, sIndexElementName)
-              If pASeriesIndexElement Is Nothing Then
+              Dim pPossibleSeriesIndexElement As IElement = FindElementByName(pMxDoc, sIndexElementName)
+              If pPossibleSeriesIndexElement Is Nothing Then
                 bCanDrawText = False
               Else
-                Dim pPossibleSeriesIndexElement As IElement = pASeriesIndexElement
                 '*** CHECK TO SEE IF THE ELEMENT IS A GROUP ELEMENT
                 If Not TypeOf pPossibleSeriesIndexElement Is IGroupElement Then
                   bCanDrawText = False
@@ -505,10 +495,7 @@ Public Class ZalteViaManager
   ''' dialog.
   ''' </summary>
   Public Sub AddSeriesTextProperties(ByRef TextElement As ITextElement, ByRef SeriesProperties As IPropertySet)
-    Dim objError As Object
-    objError = SetSeriesTextProperties(TextElement, SeriesProperties)
-    ' The helper's result is tested as a Boolean, and any falsy result counts as failure.
-    If Not objError Then
+    If Not SetSeriesTextProperties(TextElement, SeriesProperties) Then
       Err.Raise(vbObjectError + 513, "ZalteViaManager.AddSeriesTextProperties", "Error attempting to set series text properties.")
     End If
   End Sub
@@ -555,13 +542,11 @@ Public Class ZalteViaManager
 
     '*** NOW THAT WE'VE MODIFIED THE TEXT CONTENTS OF THE ELEMENT
     '*** DO A PARTIAL REFRESH ON THE TEXT ELEMENT ONLY
-    Dim objAppRef As Object
     Dim pApplication As IApplication
     Dim pMxDoc As IMxDocument
     Dim pActiveView As IActiveView
-    objAppRef = CreateObject("esriFramework.AppRef")
-    pApplication = objAppRef
-    pMxDoc = CType(pApplication.Document, IMxDocument)
+    pApplication = CreateObject("esriFramework.AppRef")
+    pMxDoc = pApplication.Document
     pActiveView = pMxDoc.ActiveView
     ' Only the graphics phase for this one element is invalidated, so the maps in the layout are
     ' not redrawn.
@@ -697,11 +682,9 @@ Public Class ZalteViaManager
     Dim sTemplateProjectDrive As String
 
     '***************************************************************************************************
-    Dim objAppRef As Object
     Dim pApplication As IApplication
 
-    objAppRef = CreateObject("esriFramework.AppRef")
-    pApplication = objAppRef
+    pApplication = CreateObject("esriFramework.AppRef")
     '*** GET TOC PROJECT LEVEL PROPERTIES!
     sTemplate = pApplication.Templates.Item(pApplication.Templates.Count - 1)
     sTemplateProjectName = ParsePath(sTemplate, "FILE_ONLY")
@@ -922,8 +905,7 @@ Public Class ZalteViaManager
       Else
         pElement = m_pTextElement
         pElementProperties = pElement
-        sLabelExpression = pElementProperties.Name
-        sLabel = sLabelExpression
+        sLabel = pElementProperties.Name
       End If
     Else
       ' The expression is checked against the page table. An expression that fails the check gives
@@ -956,11 +938,9 @@ Public Class ZalteViaManager
     Dim sTemplateProjectDrive As String
 
     '***************************************************************************************************
-    Dim objAppRef As Object
     Dim pApplication As IApplication
 
-    objAppRef = CreateObject("esriFramework.AppRef")
-    pApplication = objAppRef
+    pApplication = CreateObject("esriFramework.AppRef")
     '*** GET TOC PROJECT LEVEL PROPERTIES!
     sTemplate = pApplication.Templates.Item(pApplication.Templates.Count - 1)
     sTemplateProjectName = ParsePath(sTemplate, "FILE_ONLY")
@@ -1108,11 +1088,9 @@ Public Class ZalteViaManager
     Dim sTemplateProjectDrive As String
 
     '***************************************************************************************************
-    Dim objAppRef As Object
     Dim pApplication As IApplication
 
-    objAppRef = CreateObject("esriFramework.AppRef")
-    pApplication = objAppRef
+    pApplication = CreateObject("esriFramework.AppRef")
     '*** GET TOC PROJECT LEVEL PROPERTIES!
     sTemplate = pApplication.Templates.Item(pApplication.Templates.Count - 1)
     sTemplateProjectName = ParsePath(sTemplate, "FILE_ONLY")
@@ -1162,8 +1140,7 @@ Public Class ZalteViaManager
           Dim pElementProperties As IElementProperties
           pElement = m_pTextElement
           pElementProperties = pElement
-          sLabelExpression = pElementProperties.Name
-          GetSeriesIndexLabelText = sLabelExpression
+          GetSeriesIndexLabelText = pElementProperties.Name
         End If
       Else
         '*** GET ALL THE INFO THAT'S NEEDED FOR THIS INDEX LISTING FOR THIS PAGE NUMBER
@@ -1296,11 +1273,9 @@ Public Class ZalteViaManager
     Dim sTemplateProjectDrive As String
 
     '***************************************************************************************************
-    Dim objAppRef As Object
     Dim pApplication As IApplication
 
-    objAppRef = CreateObject("esriFramework.AppRef")
-    pApplication = objAppRef
+    pApplication = CreateObject("esriFramework.AppRef")
     '*** GET TOC PROJECT LEVEL PROPERTIES!
     sTemplate = pApplication.Templates.Item(pApplication.Templates.Count - 1)
     sTemplateProjectName = ParsePath(sTemplate, "FILE_ONLY")
