@@ -146,7 +146,6 @@ Partial Public Class SeriesTextPropertyPage
     ''' </summary>
     Public Function Applies(ByVal objects As ESRI.ArcGIS.esriSystem.ISet) As Boolean Implements IComPropertyPage.Applies
         'Only enable if valid text elements are selected
-        Dim i As Integer
         Dim pteObject As Object
         Dim pTextElement As ITextElement
         Dim bHasProperties As Boolean
@@ -184,20 +183,10 @@ Partial Public Class SeriesTextPropertyPage
         Dim pObjectCopy As ESRI.ArcGIS.esriSystem.IObjectCopy
         Dim pNewProperties As IPropertySet
         Dim pDataFrame As IMapFrame
-        Dim lTotalPageCount As Integer
         Dim lStartingPage As Integer
         Dim lPageNumber As Integer
-        Dim pMapSeriesIndexLayer As ILayer
-        Dim pFds As IFeatureClass
-        Dim pDisplayTable As IDisplayTable
-        Dim pTable As ITable
         Dim vTotalPageCount As Object
-        Dim sError As Object
-        Dim pIndexLayer As ILayer
         Dim pIndexElement As IGroupElement
-        Dim iTotalPageCount As Integer
-        Dim vDefaultPage As Object
-        Dim bSuccess As Object
         Dim pSeriesTextManager As ZalteViaManager
         Dim vWrapText As Object
         Dim pMapSeriesManager As MLCMapSeries.MLCMapSeriesManager
@@ -369,7 +358,6 @@ Partial Public Class SeriesTextPropertyPage
     Public Sub SetObjects(ByVal objects As ESRI.ArcGIS.esriSystem.ISet) Implements IComPropertyPage.SetObjects
         'Gets the current text element and its properties
 
-        Dim i As Integer
         Dim pteObject As Object
         Dim pTextElement As ITextElement
         Dim psSeriesTextProperties As IPropertySet
@@ -397,7 +385,6 @@ Partial Public Class SeriesTextPropertyPage
                     'Copy Text Element Properties
                     Dim pPropChangeCopy As IObjectCopy
                     Dim pPropToChange As IPropertySet
-                    Dim pTmpProps As IPropertySet
                     pPropToChange = psSeriesTextProperties
                     pPropChangeCopy = New ObjectCopy
 
@@ -503,21 +490,6 @@ Partial Public Class SeriesTextPropertyPage
         Dim pElement As IElement
         Dim pElementProperties As IElementProperties
         Dim pMapFrame As IMapFrame
-        Dim pMSMgr As MLCMapSeries.MLCMapSeriesManager
-        Dim pTHMgr As MLCThemes.MLCThematicSeriesManager
-        Dim pIndexMgr As MLCSeriesIndex.MLCSeriesIndexManager
-        Dim sName As String
-        Dim bDoExtraction As Object
-        Dim lPageNumber As Integer
-        Dim lNatPageNumber As Integer
-        Dim lStartingPage As Integer
-        Dim iLastPageNumber As Integer
-        Dim lTotalPageCount As Integer
-        Dim pDefaultFrame As IMapFrame
-        Dim pTable As ITable
-        Dim pFds As IFeatureClass
-        Dim pDisplayTable As IDisplayTable
-        Dim pLayer As ILayer
 
 
         '*** Get the application and the document interfaces
@@ -816,30 +788,6 @@ Partial Public Class SeriesTextPropertyPage
 
     Private Sub UpdateProperties()
         'Update the dialog properties
-        Dim i As Integer
-        Dim pElement As IElement
-        Dim pElementProperties As IElementProperties
-        Dim pMapFrame As IMapFrame
-        Dim lFieldPos As Integer
-        Dim iNewDefaultPage As Short
-        Dim bDoExtraction As Object
-        Dim pLayer As ILayer
-        Dim bSuccess As Object
-        Dim pType As Type
-        Dim pObject As Object
-        Dim pApp As IApplication
-        Dim sName As String
-        Dim lPageNumber As Object
-        Dim lNatPageNumber As Object
-        Dim lStartingPage As Object
-        Dim iLastPageNumber As Object
-        Dim sAlphaStart As String
-        Dim sAlphaEnd As String
-        Dim lTotalPageCount As Object
-        Dim pFds As IFeatureClass
-        Dim pDisplayTable As IDisplayTable
-        Dim pTable As ITable
-
 
         'Exit while initializing
         If m_bInitializing Then Return
@@ -982,7 +930,6 @@ Partial Public Class SeriesTextPropertyPage
     End Sub
 
     Private Sub cmdExpression_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdExpression.Click
-        Dim vTable As Object
         Dim pApp As IApplication
         Dim pDisplayTable As IDisplayTable
         Dim pFds As IFeatureClass
