@@ -162,7 +162,6 @@ Partial Public Class SeriesTextPropertyPage
             If TypeOf pteObject Is ITextElement Then
                 pTextElement = pteObject
                 bHasProperties = HasSeriesTextProperties(pTextElement)
-                pteObject = pTextElement
                 If bHasProperties Then
                     Applies = True
                     Exit While
@@ -188,7 +187,6 @@ Partial Public Class SeriesTextPropertyPage
         Dim vTotalPageCount As Object
         Dim pIndexElement As IGroupElement
         Dim pSeriesTextManager As ZalteViaManager
-        Dim vWrapText As Object
         Dim pMapSeriesManager As MLCMapSeries.MLCMapSeriesManager
         Dim pSeriesIndexManager As MLCSeriesIndex.MLCSeriesIndexManager
 
@@ -201,7 +199,7 @@ Partial Public Class SeriesTextPropertyPage
             pNewProperties = pObjectCopy.Copy(m_SeriesTextProperties)
 
             'Set the properties on the Property Set based on the Page contents
-            vWrapText = SetSeriesTextProperties(m_TextElement, pNewProperties)
+            SetSeriesTextProperties(m_TextElement, pNewProperties)
 
             'Setup the Text element
             pSeriesTextManager = New ZalteViaManager
@@ -235,7 +233,7 @@ Partial Public Class SeriesTextPropertyPage
                     ' the numbering the series shows. With DefaultPage 3 and StartingPage 5 the
                     ' text is set for page 7 (3 + 5 - 1). A StartingPage of 1 leaves the number
                     ' unchanged.
-                    pSeriesTextManager.SetTextToPageNumber(CInt(lPageNumber + lStartingPage - 1))
+                    pSeriesTextManager.SetTextToPageNumber(lPageNumber + lStartingPage - 1)
 
                 ElseIf pSeriesTextManager.TextSourceType = "SeriesIndexElement" Then
                     'Set series text from the parent series index element
@@ -373,23 +371,18 @@ Partial Public Class SeriesTextPropertyPage
                 'Get the selected text element
                 pTextElement = pteObject
                 bHasProperties = HasSeriesTextProperties(pTextElement)
-                pteObject = pTextElement
                 If bHasProperties Then
-                    m_TextElement = pteObject
+                    m_TextElement = pTextElement
 
                     'Get the SeriesTextProperties
-                    pTextElement = pteObject
                     psSeriesTextProperties = GetSeriesTextProperties(pTextElement)
-                    pteObject = pTextElement
 
                     'Copy Text Element Properties
                     Dim pPropChangeCopy As IObjectCopy
-                    Dim pPropToChange As IPropertySet
-                    pPropToChange = psSeriesTextProperties
                     pPropChangeCopy = New ObjectCopy
 
                     'Copy of property set
-                    m_SeriesTextProperties = pPropChangeCopy.Copy(pPropToChange)
+                    m_SeriesTextProperties = pPropChangeCopy.Copy(psSeriesTextProperties)
 
                 End If
             End If
@@ -980,18 +973,18 @@ Partial Public Class SeriesTextPropertyPage
 
             ' Descriptions are keyed by their token. A VB Collection raises an error on a
             ' duplicate key, so each token may be added only once in each branch.
-            cmpDesc.Add("Page number of current page", CStr("$$PAGE_NUMBER"))
-            cmpDesc.Add("Today's Date", CStr("$$DATE"))
-            cmpDesc.Add("Today's Date - Short Format", CStr("$$DATE_SHORT"))
-            cmpDesc.Add("Today's Date - Medium Format", CStr("$$DATE_MEDIUM"))
-            cmpDesc.Add("Today's Date - Long Format", CStr("$$DATE_LONG"))
-            cmpDesc.Add("Current Time - Short Format", CStr("$$TIME_SHORT"))
-            cmpDesc.Add("Current Time - Medium Format", CStr("$$TIME_MEDIUM"))
-            cmpDesc.Add("Current Time - Long Format", CStr("$$TIME_LONG"))
-            cmpDesc.Add("Name of current project (MXD)", CStr("$$PROJECT_NAME"))
-            cmpDesc.Add("Name of current project (MXD) with file path", CStr("$$PROJECT_FULLNAME"))
-            cmpDesc.Add("File path where current project (MXD) is stored", CStr("$$PROJECT_PATH"))
-            cmpDesc.Add("Drive letter where current project (MXD) is stored", CStr("$$PROJECT_DRIVE"))
+            cmpDesc.Add("Page number of current page", "$$PAGE_NUMBER")
+            cmpDesc.Add("Today's Date", "$$DATE")
+            cmpDesc.Add("Today's Date - Short Format", "$$DATE_SHORT")
+            cmpDesc.Add("Today's Date - Medium Format", "$$DATE_MEDIUM")
+            cmpDesc.Add("Today's Date - Long Format", "$$DATE_LONG")
+            cmpDesc.Add("Current Time - Short Format", "$$TIME_SHORT")
+            cmpDesc.Add("Current Time - Medium Format", "$$TIME_MEDIUM")
+            cmpDesc.Add("Current Time - Long Format", "$$TIME_LONG")
+            cmpDesc.Add("Name of current project (MXD)", "$$PROJECT_NAME")
+            cmpDesc.Add("Name of current project (MXD) with file path", "$$PROJECT_FULLNAME")
+            cmpDesc.Add("File path where current project (MXD) is stored", "$$PROJECT_PATH")
+            cmpDesc.Add("Drive letter where current project (MXD) is stored", "$$PROJECT_DRIVE")
 
             'Get Template options for form
             If TemplateMgr.ActiveType = "SectionTemplate" Then
@@ -1063,14 +1056,14 @@ Partial Public Class SeriesTextPropertyPage
             cmpDesc.Add("All adjacent pages to right of map", "$$ADJACENT_PAGE_RIGHT_ALL")
             cmpDesc.Add("All adjacent pages around map", "$$ADJACENT_PAGE_ALL")
 
-            cmpDesc.Add("Today's Date", CStr("$$DATE"))
-            cmpDesc.Add("Today's Date - Short Format", CStr("$$DATE_SHORT"))
-            cmpDesc.Add("Today's Date - Medium Format", CStr("$$DATE_MEDIUM"))
-            cmpDesc.Add("Today's Date - Long Format", CStr("$$DATE_LONG"))
-            cmpDesc.Add("Current Time - Short Format", CStr("$$TIME_SHORT"))
-            cmpDesc.Add("Current Time - Medium Format", CStr("$$TIME_MEDIUM"))
-            cmpDesc.Add("Current Time - Long Format", CStr("$$TIME_LONG"))
-            cmpDesc.Add("Name of map series data frame", CStr("$$FRAME_NAME"))
+            cmpDesc.Add("Today's Date", "$$DATE")
+            cmpDesc.Add("Today's Date - Short Format", "$$DATE_SHORT")
+            cmpDesc.Add("Today's Date - Medium Format", "$$DATE_MEDIUM")
+            cmpDesc.Add("Today's Date - Long Format", "$$DATE_LONG")
+            cmpDesc.Add("Current Time - Short Format", "$$TIME_SHORT")
+            cmpDesc.Add("Current Time - Medium Format", "$$TIME_MEDIUM")
+            cmpDesc.Add("Current Time - Long Format", "$$TIME_LONG")
+            cmpDesc.Add("Name of map series data frame", "$$FRAME_NAME")
 
             'Get Template options for form
             If TemplateMgr.ActiveType = "SectionTemplate" Then
@@ -1100,10 +1093,10 @@ Partial Public Class SeriesTextPropertyPage
             cmpFields.Add("$$PROJECT_PATH")
             cmpFields.Add("$$PROJECT_DRIVE")
 
-            cmpDesc.Add("Name of current project (MXD)", CStr("$$PROJECT_NAME"))
-            cmpDesc.Add("Name of current project (MXD) with file path", CStr("$$PROJECT_FULLNAME"))
-            cmpDesc.Add("File path where current project (MXD) is stored", CStr("$$PROJECT_PATH"))
-            cmpDesc.Add("Drive letter where current project (MXD) is stored", CStr("$$PROJECT_DRIVE"))
+            cmpDesc.Add("Name of current project (MXD)", "$$PROJECT_NAME")
+            cmpDesc.Add("Name of current project (MXD) with file path", "$$PROJECT_FULLNAME")
+            cmpDesc.Add("File path where current project (MXD) is stored", "$$PROJECT_PATH")
+            cmpDesc.Add("Drive letter where current project (MXD) is stored", "$$PROJECT_DRIVE")
 
             'Get the document
             pMxDoc = pApp.Document
@@ -1177,16 +1170,16 @@ Partial Public Class SeriesTextPropertyPage
 
 
             '*** Page Number
-            cmpDesc.Add("Page number of current page in Series Index", CStr("$$PAGE_NUMBER"))
-            cmpDesc.Add("Page number of current page in book", CStr("$$BOOK_PAGE_NUMBER"))
+            cmpDesc.Add("Page number of current page in Series Index", "$$PAGE_NUMBER")
+            cmpDesc.Add("Page number of current page in book", "$$BOOK_PAGE_NUMBER")
             '*** Dates and times
-            cmpDesc.Add("Today's Date", CStr("$$DATE"))
-            cmpDesc.Add("Today's Date - Short Format", CStr("$$DATE_SHORT"))
-            cmpDesc.Add("Today's Date - Medium Format", CStr("$$DATE_MEDIUM"))
-            cmpDesc.Add("Today's Date - Long Format", CStr("$$DATE_LONG"))
-            cmpDesc.Add("Current Time - Short Format", CStr("$$TIME_SHORT"))
-            cmpDesc.Add("Current Time - Medium Format", CStr("$$TIME_MEDIUM"))
-            cmpDesc.Add("Current Time - Long Format", CStr("$$TIME_LONG"))
+            cmpDesc.Add("Today's Date", "$$DATE")
+            cmpDesc.Add("Today's Date - Short Format", "$$DATE_SHORT")
+            cmpDesc.Add("Today's Date - Medium Format", "$$DATE_MEDIUM")
+            cmpDesc.Add("Today's Date - Long Format", "$$DATE_LONG")
+            cmpDesc.Add("Current Time - Short Format", "$$TIME_SHORT")
+            cmpDesc.Add("Current Time - Medium Format", "$$TIME_MEDIUM")
+            cmpDesc.Add("Current Time - Long Format", "$$TIME_LONG")
 
             'Get Template options for form
             cmpFields.Add("$$TEMPLATE_NAME")
@@ -1209,10 +1202,10 @@ Partial Public Class SeriesTextPropertyPage
             cmpFields.Add("$$PROJECT_PATH")
             cmpFields.Add("$$PROJECT_DRIVE")
 
-            cmpDesc.Add("Name of current project (MXD)", CStr("$$PROJECT_NAME"))
-            cmpDesc.Add("Name of current project (MXD) with file path", CStr("$$PROJECT_FULLNAME"))
-            cmpDesc.Add("File path where current project (MXD) is stored", CStr("$$PROJECT_PATH"))
-            cmpDesc.Add("Drive letter where current project (MXD) is stored", CStr("$$PROJECT_DRIVE"))
+            cmpDesc.Add("Name of current project (MXD)", "$$PROJECT_NAME")
+            cmpDesc.Add("Name of current project (MXD) with file path", "$$PROJECT_FULLNAME")
+            cmpDesc.Add("File path where current project (MXD) is stored", "$$PROJECT_PATH")
+            cmpDesc.Add("Drive letter where current project (MXD) is stored", "$$PROJECT_DRIVE")
 
 
             'Create the calculation table
@@ -1252,17 +1245,17 @@ Partial Public Class SeriesTextPropertyPage
             cmpDesc.Add("Theme's Custom Text #4", "$$CUSTOM_TEXT_4")
 
             cmpDesc.Add("Page number of current page", "$$PAGE_NUMBER")
-            cmpDesc.Add("Today's Date", CStr("$$DATE"))
-            cmpDesc.Add("Today's Date - Short Format", CStr("$$DATE_SHORT"))
-            cmpDesc.Add("Today's Date - Medium Format", CStr("$$DATE_MEDIUM"))
-            cmpDesc.Add("Today's Date - Long Format", CStr("$$DATE_LONG"))
-            cmpDesc.Add("Current Time - Short Format", CStr("$$TIME_SHORT"))
-            cmpDesc.Add("Current Time - Medium Format", CStr("$$TIME_MEDIUM"))
-            cmpDesc.Add("Current Time - Long Format", CStr("$$TIME_LONG"))
-            cmpDesc.Add("Name of current project (MXD)", CStr("$$PROJECT_NAME"))
-            cmpDesc.Add("Name of current project (MXD) with file path", CStr("$$PROJECT_FULLNAME"))
-            cmpDesc.Add("File path where current project (MXD) is stored", CStr("$$PROJECT_PATH"))
-            cmpDesc.Add("Drive letter where current project (MXD) is stored", CStr("$$PROJECT_DRIVE"))
+            cmpDesc.Add("Today's Date", "$$DATE")
+            cmpDesc.Add("Today's Date - Short Format", "$$DATE_SHORT")
+            cmpDesc.Add("Today's Date - Medium Format", "$$DATE_MEDIUM")
+            cmpDesc.Add("Today's Date - Long Format", "$$DATE_LONG")
+            cmpDesc.Add("Current Time - Short Format", "$$TIME_SHORT")
+            cmpDesc.Add("Current Time - Medium Format", "$$TIME_MEDIUM")
+            cmpDesc.Add("Current Time - Long Format", "$$TIME_LONG")
+            cmpDesc.Add("Name of current project (MXD)", "$$PROJECT_NAME")
+            cmpDesc.Add("Name of current project (MXD) with file path", "$$PROJECT_FULLNAME")
+            cmpDesc.Add("File path where current project (MXD) is stored", "$$PROJECT_PATH")
+            cmpDesc.Add("Drive letter where current project (MXD) is stored", "$$PROJECT_DRIVE")
             cmpDesc.Add("Name of map series data frame", "$$FRAME_NAME")
 
             'Get Template options for form
