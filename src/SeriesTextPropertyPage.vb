@@ -146,7 +146,7 @@ Partial Public Class SeriesTextPropertyPage
     ''' </summary>
     Public Function Applies(ByVal objects As ESRI.ArcGIS.esriSystem.ISet) As Boolean Implements IComPropertyPage.Applies
         'Only enable if valid text elements are selected
-        Dim pteObject As Object
+        Dim pObject As Object
         Dim pTextElement As ITextElement
         Dim bHasProperties As Boolean
 
@@ -157,17 +157,17 @@ Partial Public Class SeriesTextPropertyPage
 
         ' The set is reset so enumeration starts from its first member regardless of earlier use.
         objects.Reset()
-        pteObject = objects.Next
-        While Not (pteObject Is Nothing)
-            If TypeOf pteObject Is ITextElement Then
-                pTextElement = pteObject
+        pObject = objects.Next
+        While Not (pObject Is Nothing)
+            If TypeOf pObject Is ITextElement Then
+                pTextElement = pObject
                 bHasProperties = HasSeriesTextProperties(pTextElement)
                 If bHasProperties Then
                     Applies = True
                     Exit While
                 End If
             End If
-            pteObject = objects.Next
+            pObject = objects.Next
         End While
 
     End Function
@@ -356,37 +356,37 @@ Partial Public Class SeriesTextPropertyPage
     Public Sub SetObjects(ByVal objects As ESRI.ArcGIS.esriSystem.ISet) Implements IComPropertyPage.SetObjects
         'Gets the current text element and its properties
 
-        Dim pteObject As Object
+        Dim pObject As Object
         Dim pTextElement As ITextElement
-        Dim psSeriesTextProperties As IPropertySet
+        Dim pSeriesTextProperties As IPropertySet
         Dim bHasProperties As Boolean
 
         If objects Is Nothing Then Return
         If objects.Count = 0 Then Return
 
         objects.Reset()
-        pteObject = objects.Next
-        While Not (pteObject Is Nothing)
-            If TypeOf pteObject Is ITextElement Then
+        pObject = objects.Next
+        While Not (pObject Is Nothing)
+            If TypeOf pObject Is ITextElement Then
                 'Get the selected text element
-                pTextElement = pteObject
+                pTextElement = pObject
                 bHasProperties = HasSeriesTextProperties(pTextElement)
                 If bHasProperties Then
                     m_TextElement = pTextElement
 
                     'Get the SeriesTextProperties
-                    psSeriesTextProperties = GetSeriesTextProperties(pTextElement)
+                    pSeriesTextProperties = GetSeriesTextProperties(pTextElement)
 
                     'Copy Text Element Properties
-                    Dim pPropChangeCopy As IObjectCopy
-                    pPropChangeCopy = New ObjectCopy
+                    Dim pObjectCopy As IObjectCopy
+                    pObjectCopy = New ObjectCopy
 
                     'Copy of property set
-                    m_SeriesTextProperties = pPropChangeCopy.Copy(psSeriesTextProperties)
+                    m_SeriesTextProperties = pObjectCopy.Copy(pSeriesTextProperties)
 
                 End If
             End If
-            pteObject = objects.Next
+            pObject = objects.Next
         End While
 
     End Sub
@@ -931,7 +931,7 @@ Partial Public Class SeriesTextPropertyPage
         Dim cmpFields As Microsoft.VisualBasic.Collection
         Dim cmpDesc As Microsoft.VisualBasic.Collection
         Dim sTextExpression As String
-        Dim pITable As ITable
+        Dim pTable As ITable
 
 
         'Build expression collection of fields/info and descriptions
@@ -1006,7 +1006,7 @@ Partial Public Class SeriesTextPropertyPage
             End If
 
             '   Create the calculation table
-            sTextExpression = m_pExpressionBuilder.EditExpression(pITable, txtExpression.Text, cmpFields, cmpDesc)
+            sTextExpression = m_pExpressionBuilder.EditExpression(pTable, txtExpression.Text, cmpFields, cmpDesc)
 
         ElseIf m_sTextSourceType = "MapSeriesFrame" Then
             ''' Series Map Frame Properties Stored:
@@ -1131,8 +1131,8 @@ Partial Public Class SeriesTextPropertyPage
             pDisplayTable = m_pIndexLayer
 
             'Call Expression Builder and populate property on dialog
-            pITable = pDisplayTable.DisplayTable
-            sTextExpression = m_pExpressionBuilder.EditExpression(pITable, txtExpression.Text, cmpFields, cmpDesc)
+            pTable = pDisplayTable.DisplayTable
+            sTextExpression = m_pExpressionBuilder.EditExpression(pTable, txtExpression.Text, cmpFields, cmpDesc)
 
         ElseIf m_sTextSourceType = "SeriesIndexElement" Then
             ''' Series Map Frame Properties Stored:
@@ -1210,7 +1210,7 @@ Partial Public Class SeriesTextPropertyPage
 
             'Create the calculation table
             '   Populate property on dialog
-            sTextExpression = m_pExpressionBuilder.EditExpression(pITable, txtExpression.Text, _
+            sTextExpression = m_pExpressionBuilder.EditExpression(pTable, txtExpression.Text, _
                                                                     cmpFields, cmpDesc)
 
         ElseIf m_sTextSourceType = "ThematicSeriesFrame" Then
@@ -1279,7 +1279,7 @@ Partial Public Class SeriesTextPropertyPage
 
             'Create the calculation table
             'Call Expression Builder and populate property on dialog
-            sTextExpression = m_pExpressionBuilder.EditExpression(pITable, txtExpression.Text, cmpFields, cmpDesc)
+            sTextExpression = m_pExpressionBuilder.EditExpression(pTable, txtExpression.Text, cmpFields, cmpDesc)
 
         End If
 
