@@ -509,7 +509,7 @@ Partial Public Class SeriesTextPropertyPage
         pLayoutElement = pLayoutGraphics.Next
         While Not (pLayoutElement Is Nothing)
 
-            '   If it is a group element, process it's children
+            '   If it is a frame, process it
             If TypeOf pLayoutElement Is IMapFrame Then
                 'Process this frame
                 pMapFrame = pLayoutElement
@@ -526,7 +526,7 @@ Partial Public Class SeriesTextPropertyPage
 
                 '   If it is a Thematic Series Frame, add it
                 If m_pThematicSeriesManager.IsThematicSeriesFrame(pMapFrame) Then
-                    'This is a Series Map Frame
+                    'This is a Thematic Series Frame
                     If Not (m_pThematicSeriesManager.CanDrawThemes(pMapFrame)) Then
                     Else
                         'Add to collection
@@ -556,7 +556,7 @@ Partial Public Class SeriesTextPropertyPage
 
                         '   If it is a Thematic Series Frame, add it
                         If m_pThematicSeriesManager.IsThematicSeriesFrame(pMapFrame) Then
-                            'This is a Series Map Frame
+                            'This is a Thematic Series Frame
                             If Not (m_pThematicSeriesManager.CanDrawThemes(pMapFrame)) Then
                             Else
                                 'Add to collection
@@ -574,7 +574,7 @@ Partial Public Class SeriesTextPropertyPage
 
                 '   If it is a Series Index Element, add it
                 If (m_pSeriesIndexManager.IsSeriesIndexElement(pGroupElement)) Then
-                    'This is a Series Map Frame
+                    'This is a Series Index Element
                     If Not (m_pSeriesIndexManager.CanDrawIndex(pGroupElement)) Then
                     Else
                         'Add to collection
@@ -599,7 +599,7 @@ Partial Public Class SeriesTextPropertyPage
 
                         '   If it is a Thematic Series Frame, add it
                         If m_pThematicSeriesManager.IsThematicSeriesFrame(pMapFrame) Then
-                            'This is a Series Map Frame
+                            'This is a Thematic Series Frame
                             If Not (m_pThematicSeriesManager.CanDrawThemes(pMapFrame)) Then
                             Else
                                 'Add to collection
@@ -626,7 +626,7 @@ Partial Public Class SeriesTextPropertyPage
             cmbMapSeriesFrame.Items.Add(pElementProperties.Name)
         Next i
 
-        '*** Populate the map frame dropdown
+        '*** Populate the thematic frame dropdown
         cmbThematicSeriesFrame.Items.Clear()
         cmbThematicSeriesFrame.Items.Add("<None>")
         For i = 1 To m_pThematicSeriesFrames.Count
@@ -748,7 +748,7 @@ Partial Public Class SeriesTextPropertyPage
         End If
 
 
-        '*** Populate Series Series Frame comboboxes
+        '*** Populate Series Frame comboboxes
         cmbMapSeriesFrame.Text = m_sMapSeriesFrameName
         cmbThematicSeriesFrame.Text = m_sThematicSeriesFrameName
         cmbSeriesIndexElement.Text = m_sSeriesIndexElementName
