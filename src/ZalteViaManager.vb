@@ -1215,7 +1215,7 @@ Public Class ZalteViaManager
         ' Unlike the other label builders, TEMPLATE_NAME here comes from the book manager's
         ' TemplateName for the active key, not from ActiveName. The section and book lookups run
         ' without checking ActiveType.
-        Dim sTemplatePath As String = pBookLayoutManager.TemplateName(sTemplateKey)
+        Dim sTemplateName As String = pBookLayoutManager.TemplateName(sTemplateKey)
 
         sSectionName = pBookLayoutManager.SectionName(sParentSectionKey)
         sBookName = pBookLayoutManager.BookName(sParentBookKey)
@@ -1238,7 +1238,7 @@ Public Class ZalteViaManager
         lTemplatePageCount = pBookLayoutManager.TemplatePageCount(sTemplateKey)
         lSectionPageCount = pBookLayoutManager.SectionPageCount(sParentSectionKey)
         lBookPageCount = pBookLayoutManager.BookPageCount(sParentBookKey)
-        pCollection.Add(sTemplatePath, "TEMPLATE_NAME")
+        pCollection.Add(sTemplateName, "TEMPLATE_NAME")
         pCollection.Add(sSectionName, "SECTION_NAME")
         pCollection.Add(sBookName, "BOOK_NAME")
 
